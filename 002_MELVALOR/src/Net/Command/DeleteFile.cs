@@ -1,0 +1,70 @@
+using System;
+using MELVALOR.IO;
+using MELVALOR.PathString;
+
+namespace MELVALOR.Net.Command
+{
+    /// <summary>
+    /// ファイルを削除するコマンドを表すクラスです。
+    /// </summary>
+    internal class DeleteFile : FtpCommand
+    {
+        /// <summary>
+        /// 削除するファイルを表すPathStringクラスのオブジェクトです。
+        /// </summary>
+        private readonly FilePath file;
+
+        public DeleteFile(FilePath path)
+        {
+            file = path;
+        }
+
+        protected override bool ExecuteCore()
+        {
+            string t;
+
+            // コマンドを作成する
+            if (file.Parent2.Equals(session.CurrentPath))
+            {
+                // 目的のパスが現在のカレントディレクトリの下の場合は相対パスで削除する
+                t = "DELE " + file.Name2;
+            }
+            else
+            {
+                // 目的のパスが現在のカレントディレクトリの下にない場合は絶対パスで削除する
+                t = "DELE " + file.Path2;
+            }
+
+            // コマンドを送信してファイルを削除する
+            SendCommand(t);
+
+            // レスポンスの値
+            switch (response.Code)
+            {
+                case (ReplyCode)226:
+                case (ReplyCode)250:
+                    // 削除に成功した場合
+                    return true;
+
+                case (ReplyCode)550:
+                    // 削除に失敗した時
+                    {
+                        string msg = "ファイル又は、フォルダの削除に失敗しました。\r\n"
+                                     + "ファイル又は、フォルダ " + file.Path2 + " は存在しないか、アクセスできない状態です。";
+                        result = new FtpErrorException(response, t, msg);
+                        return false;
+                    }
+
+                case (ReplyCode)10001:
+                    // サーバーからのレスポンスがなかった時
+                    result = new FtpErrorException(response, t, "サーバーからのレスポンスがありませんでした。\r\n通信はタイムアウトしました。");
+                    return false;
+
+                default:
+                    // それ以外の状態
+                    result = new FtpErrorException(response, t);
+                    return false;
+            }
+        }
+    }
+}

@@ -1,0 +1,34 @@
+namespace MELVALOR.Net.Command
+{
+    /// <summary>
+    /// NOOP実行のコマンドを表すクラスです。
+    /// </summary>
+    internal class NoOpCommand : FtpCommand
+    {
+        public NoOpCommand() { }
+
+        protected override bool ExecuteCore()
+        {
+            string t = "NOOP";
+
+            //　コマンドを送信
+            SendCommand(t);
+            switch (response.Code)
+            {
+                case (ReplyCode)200:
+                    // 成功した場合
+                    return true;
+
+                case (ReplyCode)10001:
+                    // サーバーからのレスポンスがなかった時
+                    result = new FtpErrorException(response, t, "サーバーからのレスポンスがありませんでした。\r\n通信はタイムアウトしました。");
+                    return false;
+
+                default:
+                    // それ以外の状態
+                    result = new FtpErrorException(response, t);
+                    return false;
+            }
+        }
+    }
+}

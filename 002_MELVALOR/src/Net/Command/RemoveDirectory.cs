@@ -1,0 +1,69 @@
+using MELVALOR.IO;
+using MELVALOR.PathString;
+
+namespace MELVALOR.Net.Command
+{
+    /// <summary>
+    /// フォルダを削除するコマンドを表すクラスです。
+    /// </summary>
+    internal class RemoveDirectory : FtpCommand
+    {
+        /// <summary>
+        /// 削除するディレクトリを表すPathStringクラスのオブジェクトです。
+        /// </summary>
+        private readonly DirectoryPath directory;
+
+        public RemoveDirectory(DirectoryPath path)
+        {
+            directory = path;
+        }
+
+        protected override bool ExecuteCore()
+        {
+            string t;
+
+            // コマンドを作成する
+            if (directory.Parent3.Equals(session.CurrentPath))
+            {
+                // 目的のフォルダがカレントディレクトリに存在する場合
+                t = "RMD " + directory.Name3;
+            }
+            else
+            {
+                // カレントディレクトリに目的のフォルダが存在しない場合
+                t = "RMD " + directory.Path3;
+            }
+
+            // コマンドを送信してディレクトリを削除する
+            SendCommand(t);
+
+            // 受信したレスポンス
+            switch (response.Code)
+            {
+                case (ReplyCode)250:
+                case (ReplyCode)257:
+                    // 削除に成功した場合
+                    return true;
+
+                case (ReplyCode)550:
+                    // 削除に失敗した時
+                    {
+                        string msg = "ファイル又は、フォルダの削除に失敗しました。\r\n"
+                                     + "ファイル又は、フォルダ " + directory.Path3 + " は存在しないか、アクセスできない状態です。";
+                        result = new FtpErrorException(response, t, msg);
+                        return false;
+                    }
+
+                case (ReplyCode)10001:
+                    // サーバーからのレスポンスがなかった時
+                    result = new FtpErrorException(response, t, "サーバーからのレスポンスがありませんでした。\r\n通信はタイムアウトしました。");
+                    return false;
+
+                default:
+                    // それ以外の状態
+                    result = new FtpErrorException(response, t);
+                    return false;
+            }
+        }
+    }
+}

@@ -1,0 +1,46 @@
+namespace MELVALOR.Net.Command
+{
+    /// <summary>
+    /// サーバーの固有命令を実行するコマンドを表すクラスです。
+    /// </summary>
+    internal class SiteCommand : FtpCommand
+    {
+        /// <summary>
+        /// 実行の際に追加して送る文字列を指定します。
+        /// </summary>
+        private readonly string order;
+
+        /// <summary>
+        /// Sendコマンドのインスタンスを初期化します。
+        /// </summary>
+        /// <param name="order">実行命令を指定します。</param>
+        public SiteCommand(string order)
+        {
+            this.order = order;
+        }
+
+        protected override bool ExecuteCore()
+        {
+            string t = "SITE " + order;
+
+            // コマンドの送信
+            SendCommand(t);
+
+            // レスポンスの値
+            switch (response.Code)
+            {
+                case (ReplyCode)200:
+                case (ReplyCode)250:
+                    return true;
+
+                case (ReplyCode)10001:
+                    result = new FtpErrorException(response, t, "サーバーからのレスポンスがありませんでした。\r\n通信はタイムアウトしました。");
+                    return false;
+
+                default:
+                    result = new FtpErrorException(response, t);
+                    return false;
+            }
+        }
+    }
+}

@@ -1,0 +1,34 @@
+using MELVALOR.IO;
+using MELVALOR.PathString;
+using System.IO;
+
+namespace MELVALOR.Net.Command
+{
+    /// <summary>
+    /// ファイルをアップロードするコマンドを表すクラスです。
+    /// </summary>
+    internal partial class StoreCommand2 : FtpCommand
+    {
+        /// <summary>
+        /// アップロードするファイルを表すPathStringクラスのインスタンスです。
+        /// </summary>
+        private FilePath file;
+
+        /// <summary>
+        /// データコネクションを用意したコマンドのインスタンスです。
+        /// </summary>
+        private DataCommand dataCommand;
+
+        /// <summary>
+        /// アップロードするデータを格納したストリームです。
+        /// </summary>
+        private Stream stream;
+
+        public StoreCommand2(DataCommand command, FilePath path, Stream input)
+        {
+            dataCommand = command;
+            file = path;
+            stream = input;
+        }
+    }
+}

@@ -1,0 +1,73 @@
+using System;
+using MELVALOR.IO;
+using MELVALOR.PathString;
+
+namespace MELVALOR.Net.Command.a
+{
+    /// <summary>
+    /// フォルダを作成するコマンドを表すクラスです。
+    /// </summary>
+    internal class MakeDirectory : FtpCommand
+    {
+        /// <summary>
+        /// 作成するディレクトリを表すPathStringクラスのオブジェクトです。
+        /// </summary>
+        private readonly DirectoryPath directory;
+
+        public MakeDirectory(DirectoryPath path)
+        {
+            directory = path;
+        }
+
+        protected override bool ExecuteCore()
+        {
+            string t;
+
+            // コマンドを作成する
+            if (directory.Parent3.Equals(session.CurrentPath))
+            {
+                // カレントディレクトリにディレクトリを作成する場合
+                t = "MKD " + directory.Name3;
+            }
+            else
+            {
+                // カレントディレクトリ以外にディレクトリを作成する場合
+                t = "MKD " + directory.Path3;
+            }
+
+            //　作成コマンドを送信
+            SendCommand(t);
+
+            // レスポンスの値
+            switch (response.Code)
+            {
+                case (ReplyCode)250:
+                case (ReplyCode)257:
+                    // 作成に成功した場合
+                    return true;
+
+                case (ReplyCode)550:
+                    // 作成に失敗した時（存在しないディレクトリを参照しようとした時）
+                    result = new FtpErrorException(response, t, "存在しないディレクトリを参照しようとしました。\r\n"
+                                                    + directory.Path3);
+                    return false;
+
+                case (ReplyCode)521:
+                    // 作成に失敗した時（ファイル/フォルダがすでに存在する場合）
+                    result = new FtpErrorException(response, t, "ディレクトリを作成できません。ディレクトリはすでに存在します。\r\n"
+                                                    + directory.Path3);
+                    return false;
+
+                case (ReplyCode)10001:
+                    // サーバーからのレスポンスがなかった時
+                    result = new FtpErrorException(response, t, "サーバーからのレスポンスがありませんでした。\r\n通信はタイムアウトしました。");
+                    return false;
+
+                default:
+                    // それ以外の状態
+                    result = new FtpErrorException(response, t);
+                    return false;
+            }
+        }
+    }
+}

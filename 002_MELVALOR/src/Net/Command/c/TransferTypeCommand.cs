@@ -1,0 +1,60 @@
+namespace MELVALOR.Net.Command.c
+{
+    /// <summary>
+    /// 転送タイプを変更するコマンドを扱うクラスです。
+    /// </summary>
+    internal class TransferTypeCommand : FtpCommand
+    {
+        /// <summary>
+        /// データの転送タイプを表す値です。
+        /// </summary>
+        private readonly TransferTypes transferType;
+
+        /// <summary>
+        /// Typeコマンドのインスタンスを初期化します。
+        /// </summary>
+        /// <param name="type">データの転送タイプを表します。</param>
+        public TransferTypeCommand(TransferTypes type)
+        {
+            transferType = type;
+        }
+
+        protected override bool ExecuteCore()
+        {
+            // コマンドの文字列
+            string t = string.Empty;
+
+            // コマンド処理を決める
+            switch (transferType)
+            {
+                case TransferTypes.ASCII:
+                    // データタイプがASCIIの場合
+                    t = "TYPE A";
+                    break;
+
+                case TransferTypes.BINARY:
+                    // データタイプがBINARYの場合
+                    t = "TYPE I";
+                    break;
+            }
+
+            SendCommand(t);
+            switch (response.Code)
+            {
+                case (ReplyCode)200:
+                    // 成功した場合
+                    return true;
+
+                case (ReplyCode)10001:
+                    // サーバーからのレスポンスがなかった時
+                    result = new FtpErrorException(response, t, "サーバーからのレスポンスがありませんでした。\r\n通信はタイムアウトしました。");
+                    return false;
+
+                default:
+                    // それ以外の状態
+                    result = new FtpErrorException(response, t);
+                    return false;
+            }
+        }
+    }
+}
