@@ -100,6 +100,17 @@ namespace MELVALOR.IO
 		}
 
 		/// <summary>
+		/// コマンドを順に実行し、失敗した場合はその理由を例外として投げます。
+		/// </summary>
+		/// <param name="commands">実行するコマンド</param>
+		internal void Run( params FtpCommand[] commands ) {
+			CompositeCommand command = new CompositeCommand( commands );
+			FtpClient.Execute( command );
+			if ( command.HasFailed )
+				throw command.Result;
+		}
+
+		/// <summary>
 		/// ワイルドカードをRegex表現に変換します。
 		/// </summary>
 		/// <param name="WildCard"></param>
@@ -289,8 +300,8 @@ namespace MELVALOR.IO
                 existsCache.SetExists( true );
 				return;
 			}
-            FtpCommand Command = FtpClient.Builder.ViewMetadata( directoryPath.Parent3 );
-            FileCommand RefreshCommand = FtpClient.Builder.RefreshMetadata( directoryPath.Parent3 );
+            FtpCommand Command = FtpClient.Builder.CreateFileInfoCommand( directoryPath.Parent3 );
+            FileCommand RefreshCommand = FtpClient.Builder.CreateListCommand( directoryPath.Parent3 );
 
             CompositeCommand compositeCommand = new CompositeCommand( new FtpCommand[ 2 ] { Command, RefreshCommand } );
 
@@ -328,6 +339,54 @@ namespace MELVALOR.IO
 				Parent.Make();
 			FtpClient.InvalidateListCache( directoryPath );
 			this.Create();
+		}
+		/// <summary>
+		/// ディレクトリのリストを取得してキャッシュに格納します。
+		/// </summary>
+		private void ViewPathList() {
+			if ( PathList.IsValid )
+				return;
+			FileCommand command = FtpClient.Builder.CreateListCommand( directoryPath );
+			Run( FtpClient.Builder.CreateFileInfoCommand( directoryPath ), command );
+			ArrayList files = new ArrayList();
+			ArrayList directories = new ArrayList();
+			foreach ( ListData data in FtpClient.ListDataLoader.GetDatas( command.FileName ) ) {
+				if ( data.IsDirectory )
+					directories.Add( new DirectoryInfo( FtpClient, directoryPath, data ) );
+				else files.Add( new FileInfo( FtpClient, directoryPath, data ) );
+			}
+			PathList.SetListing( ( FileInfo[] )files.ToArray( typeof( FileInfo ) ), ( DirectoryInfo[] )directories.ToArray( typeof( DirectoryInfo ) ) );
+		}
+		/// <summary>
+		/// ディレクトリを作成します。
+		/// </summary>
+		private void Create() {
+			Run( FtpClient.Builder.CreateFileInfoCommand( directoryPath.Parent3 ), new Net.Command.a.MakeDirectory( directoryPath ) );
+			existsCache.SetExists( true );
+		}
+		/// <summary>
+		/// ディレクトリの権限を変更します。
+		/// </summary>
+		/// <param name="permission">設定する権限</param>
+		private void Chmod( Permission permission ) {
+			Run( FtpClient.Builder.CreateChmodCommand( permission, directoryPath ) );
+		}
+		/// <summary>
+		/// 空のディレクトリを削除します。
+		/// </summary>
+		public void Delete() {
+			Run( FtpClient.Builder.CreateFileInfoCommand( directoryPath.Parent3 ), new RemoveDirectory( directoryPath ) );
+			Refresh();
+		}
+		/// <summary>
+		/// ディレクトリを新しいパスに移動します。
+		/// </summary>
+		/// <param name="destDirName">移動先のパス</param>
+		public void MoveTo( string destDirName ) {
+			DirectoryPath destination = new DirectoryPath( destDirName );
+			Run( FtpClient.Builder.CreateFileInfoCommand( directoryPath.Parent3 ), new RenameCommand( directoryPath, destination ) );
+			Refresh();
+			directoryPath = destination;
 		}
 		/// <summary>
 		/// FTPディレクトリの情報を更新します。
@@ -473,6 +532,63 @@ namespace MELVALOR.IO
 			if ( metadataCache.IsValid )
 				return;
 			this.Exists0();
+		}
+		/// <summary>
+		/// ファイルのリストを取得して、存在とメタデータをキャッシュに格納する
+		/// </summary>
+		private void Exists0() {
+			FileCommand list = FtpClient.Builder.CreateNameListCommand( filePath );
+			CompositeCommand command = new CompositeCommand( FtpClient.Builder.CreateFileInfoCommand( filePath.Parent2 ), list );
+			FtpClient.Execute( command );
+			if ( !command.HasFailed )
+				foreach ( ListData data in FtpClient.ListDataLoader.GetDatas( list.FileName ) )
+					if ( !data.IsDirectory && data.Name.Equals( Name ) ) {
+						InitCache( data );
+						existsCache.SetExists( true );
+						return;
+					}
+			existsCache.SetExists( false );
+		}
+		/// <summary>
+		/// ファイルをダウンロードして指定したStreamへ書き込む
+		/// </summary>
+		/// <param name="stream">書き込み先</param>
+		internal void WriteTo0( global::System.IO.Stream stream ) {
+			DataCommand data = FtpClient.Builder.CreateTransferCommand();
+			Run( FtpClient.Builder.CreateFileInfoCommand( filePath.Parent2 ), new Net.Command.c.TransferTypeCommand( transferType ), data, new RetrieveCommand( data, filePath, stream ) );
+		}
+		/// <summary>
+		/// 指定したStreamの内容をファイルとしてアップロードする
+		/// </summary>
+		/// <param name="stream">読み込み元</param>
+		internal void ReadFrom0( global::System.IO.Stream stream ) {
+			DataCommand data = FtpClient.Builder.CreateTransferCommand();
+			Run( FtpClient.Builder.CreateFileInfoCommand( filePath.Parent2 ), new Net.Command.c.TransferTypeCommand( transferType ), data, new StoreCommand2( data, filePath, stream ) );
+			Refresh();
+		}
+		/// <summary>
+		/// ファイルの権限を変更します。
+		/// </summary>
+		/// <param name="permission">設定する権限</param>
+		private void Chmod( Permission permission ) {
+			Run( FtpClient.Builder.CreateChmodCommand( permission, filePath ) );
+		}
+		/// <summary>
+		/// ファイルを削除します。
+		/// </summary>
+		public void Delete() {
+			Run( FtpClient.Builder.CreateFileInfoCommand( filePath.Parent2 ), new DeleteFile( filePath ) );
+			Refresh();
+		}
+		/// <summary>
+		/// ファイルを新しい場所に移動します。
+		/// </summary>
+		/// <param name="destFileName">移動先のパス</param>
+		public void MoveTo( string destFileName ) {
+			FilePath destination = new FilePath( destFileName );
+			Run( FtpClient.Builder.CreateFileInfoCommand( filePath.Parent2 ), new RenameCommand( filePath, destination ) );
+			Refresh();
+			filePath = destination;
 		}
 		/// <summary>
 		/// このファイルの完全パスにある既存のファイルを新しいファイルにコピーし、既存のファイルを上書きするオプションを指定します。
@@ -689,6 +805,7 @@ namespace MELVALOR.IO
 			{
 				global::System.IO.MemoryStream TargetStream = new global::System.IO.MemoryStream();
 				innerStream.WriteTo( TargetStream );
+				TargetStream.Position = 0;
 				innerFile.ReadFrom0( TargetStream );
 			}
 			innerStream.Close();

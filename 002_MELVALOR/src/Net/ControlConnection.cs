@@ -166,7 +166,11 @@ namespace MELVALOR.Net {
 			//待機ロック解除
 			Monitor.Exit(_PipelineSyncObj);
 
-			OnMessageSent(command);
+			//メッセージスレッドがコマンドを完了するまで待機
+			lock(_DebugLogSyncObj) {
+				while(!command.IsComplete)
+					Monitor.Wait(_DebugLogSyncObj);
+			}
 		}
 
 		//メッセージスレッド
@@ -198,7 +202,7 @@ namespace MELVALOR.Net {
 				commandpointer.MessageSent += new MessageSendHandler(OnCommandMessageSent);
 				commandpointer.MessageReceived	+= new MessageReceiveHandler(OnCommandMessageReceived);
 
-				commandpointer.Process(_Socket,this._Timeout,this._DefaultCommandEncoding,this._FtpEnvironment);
+				commandpointer.Execute(_Socket,this._Timeout,this._DefaultCommandEncoding,this._FtpEnvironment);
 
 				commandpointer.MessageSent -= new MessageSendHandler(OnCommandMessageSent);
 				commandpointer.MessageReceived -= new MessageReceiveHandler(OnCommandMessageReceived);
@@ -218,6 +222,7 @@ namespace MELVALOR.Net {
 			FtpCommand tmp = (FtpCommand)command;
 			_MessageLog.Append(e);
 			_DebugLog.LogSendMessage(e.Message);
+			OnMessageSent(e);
 
 			//待機中のスレッドを再開させる
 			Monitor.Enter(_DebugLogSyncObj);
@@ -231,6 +236,7 @@ namespace MELVALOR.Net {
 			FtpCommand tmp = (FtpCommand)command;
 			_MessageLog.Append(e);
 			_DebugLog.LogReceiveMessage(e.Message);
+			OnMessageReceived(e);
 
 			//待機中のスレッドを再開させる
 			Monitor.Enter(_DebugLogSyncObj);

@@ -39,5 +39,37 @@ namespace MELVALOR.Net.Command
             bufferSize = size;
             acceptTimeout = timeout;
         }
+
+        protected override bool ExecuteCore()
+        {
+            // 待ち受けを開始できるポートを探す
+            ActiveDataConnection connection = portEntry.TryOpenConnection(address);
+            if (connection == null)
+            {
+                throw new ActivePortOpenException();
+            }
+            connection.SendBufferSize = bufferSize;
+            connection.ReceiveBufferSize = bufferSize;
+            dataConnection = connection;
+
+            string t = "PORT " + connection.GetPortArgument();
+            SendCommand(t);
+            switch (response.Code)
+            {
+                case ReplyCode.CommandOkay:
+                    dataConnection.SendProgress += new InternalMessageHandler(HandleTransferStarted);
+                    dataConnection.ReceiveProgress += new InternalMessageHandler(HandleTransferCompleted);
+                    return true;
+
+                case ReplyCode.ResponseTimeout:
+                    // サーバーからのレスポンスがなかった時
+                    result = new FtpErrorException(response, t, "サーバーからのレスポンスがありませんでした。\r\n通信はタイムアウトしました。");
+                    return false;
+
+                default:
+                    result = new FtpErrorException(response, t);
+                    return false;
+            }
+        }
     }
 }

@@ -30,7 +30,7 @@ namespace MELVALOR.Net.Command
             if (session.NoFullPathAccess)
             {
                 // 目的のディレクトリまでの移動経路をキューに格納します
-                Queue qu = new Queue(session.CurrentPath.__n32ebb1abcc1c601ceb9c4e3c(target));
+                Queue qu = new Queue(session.CurrentPath.GetRelativePath(target));
 
                 // ルートからの再実行は1回だけ行う
                 bool try_recommand = true;
@@ -56,7 +56,7 @@ namespace MELVALOR.Net.Command
 
                             // 再度目的のディレクトリを探す
                             //（トップディレクトリに戻って移動し直す）
-                            foreach (string s in new DirectoryPath().__n32ebb1abcc1c601ceb9c4e3c(target))
+                            foreach (string s in new DirectoryPath().GetRelativePath(target))
                             {
                                 qu.Enqueue(s);
                             }

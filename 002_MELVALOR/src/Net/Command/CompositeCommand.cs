@@ -8,6 +8,11 @@ namespace MELVALOR.Net.Command
 	internal partial class CompositeCommand : FtpCommand
 	{
 		/// <summary>
+		/// 実行するコマンドのリストです。
+		/// </summary>
+		private ArrayList m_commands;
+
+		/// <summary>
 		/// 実行するコマンドを指定して生成します。
 		/// </summary>
 		/// <param name="commands">実行するコマンド</param>
@@ -21,6 +26,25 @@ namespace MELVALOR.Net.Command
 		/// <param name="command">追加するコマンド</param>
 		protected void AddCommand(FtpCommand command) {
 			m_commands.Add(command);
+		}
+
+		/// <summary>
+		/// 子コマンドを順に実行し、失敗した子コマンドの結果で失敗します。
+		/// </summary>
+		/// <returns>すべての子コマンドが成功した場合はTrue。</returns>
+		protected override bool ExecuteCore() {
+			foreach (FtpCommand command in m_commands) {
+				command.MessageSent += new MessageSendHandler(OnChildMessageSent);
+				command.MessageReceived += new MessageReceiveHandler(OnChildMessageReceived);
+				RunCommand(command);
+				command.MessageSent -= new MessageSendHandler(OnChildMessageSent);
+				command.MessageReceived -= new MessageReceiveHandler(OnChildMessageReceived);
+				if (command.HasFailed) {
+					result = command.Result;
+					return false;
+				}
+			}
+			return true;
 		}
 
 		/// <summary>

@@ -8,6 +8,16 @@ namespace MELVALOR.Net.Command
 	/// </summary>
 	internal partial class DownloadStream : FtpCommand
 	{
+		private readonly DataCommand m_dataCommand;
+		private readonly MemoryStream m_stream;
+		private readonly IPath m_path;
+
+		/// <summary>
+		/// 受信したリストを返します。
+		/// </summary>
+		public string Text { get { return m_text; } }
+		private string m_text;
+
 		/// <summary>
 		/// データコマンドと対象のパスを指定して生成します。
 		/// </summary>
@@ -17,6 +27,18 @@ namespace MELVALOR.Net.Command
 			m_dataCommand = dataCommand;
 			m_stream = new MemoryStream();
 			m_path = path;
+		}
+
+		/// <summary>
+		/// LISTコマンドでリストを受信します。
+		/// </summary>
+		/// <returns>受信できた場合はTrue。</returns>
+		protected override bool ExecuteCore() {
+			if (!TransferData("LIST" + PathArgument(m_path), m_dataCommand, m_stream, false)) {
+				return false;
+			}
+			m_text = Encoding.GetString(m_stream.ToArray());
+			return true;
 		}
 	}
 }

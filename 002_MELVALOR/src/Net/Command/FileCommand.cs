@@ -12,6 +12,11 @@ namespace MELVALOR.Net.Command
 		/// </summary>
 		public string FileName { get { return m_fileName; } }
 
+		private readonly IPath m_path;
+		private readonly DirectoryCache m_cache;
+		private readonly DebugLogger m_logger;
+		private string m_fileName;
+
 		/// <summary>
 		/// 対象のパス、キャッシュ、ロガーを指定して生成します。
 		/// </summary>
@@ -25,12 +30,12 @@ namespace MELVALOR.Net.Command
 		/// キャッシュからファイル名を取得し、なければコマンドを実行してキャッシュを更新します。
 		/// </summary>
 		/// <returns>ファイル名を取得できた場合はTrue。</returns>
-		protected override bool ExecuteCommand() {
+		protected override bool ExecuteCore() {
 			m_fileName = m_cache.GetContent(m_path);
 			if (m_fileName != null) {
 				return true;
 			}
-			if (!base.ExecuteCommand()) {
+			if (!base.ExecuteCore()) {
 				return false;
 			}
 			m_logger.LogListData(GetTransferTarget());
@@ -38,5 +43,10 @@ namespace MELVALOR.Net.Command
 			m_fileName = m_cache.GetContent(m_path);
 			return m_fileName != null;
 		}
+
+		/// <summary>
+		/// 転送で取得したデータを返します。
+		/// </summary>
+		protected abstract string GetTransferTarget();
 	}
 }

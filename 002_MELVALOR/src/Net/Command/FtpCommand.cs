@@ -1,6 +1,8 @@
 using System;
+using System.IO;
 using System.Net.Sockets;
 using System.Text;
+using MELVALOR.PathString;
 
 namespace MELVALOR.Net.Command
 {
@@ -369,6 +371,55 @@ namespace MELVALOR.Net.Command
 
             // 値を返します
             return text;
+        }
+
+        /// <summary>
+        /// データコネクションを使うコマンドを送信し、転送の後で完了のレスポンスを受信します。
+        /// </summary>
+        /// <param name="command">サーバーへ送信するコマンドを指定します。</param>
+        /// <param name="dataCommand">データコネクションを用意したコマンドを指定します。</param>
+        /// <param name="stream">送信するデータ、または受信したデータを書き込むストリームを指定します。</param>
+        /// <param name="upload">送信する場合はtrueを指定します。</param>
+        /// <returns>転送に成功したらtrueを返します。</returns>
+        protected bool TransferData(string command, DataCommand dataCommand, Stream stream, bool upload)
+        {
+            SendCommand(command);
+            if (response.Code != ReplyCode.FileStatusOkay && response.Code != ReplyCode.DataConnectionAlreadyOpen)
+            {
+                if (response.Code == ReplyCode.ResponseTimeout)
+                {
+                    result = new FtpErrorException(response, command, "サーバーからのレスポンスがありませんでした。\r\n通信はタイムアウトしました。");
+                }
+                else
+                {
+                    result = new FtpErrorException(response, command);
+                }
+                return false;
+            }
+
+            bool transferred = upload ? dataCommand.DataConnection.Send(stream, timeout) : dataCommand.DataConnection.Receive(stream, timeout);
+
+            // 転送完了のレスポンスを受信する
+            response.Reset();
+            SendCommand(null);
+            if (transferred && (response.Code == ReplyCode.ClosingDataConnection || response.Code == ReplyCode.RequestedActionOkay))
+            {
+                return true;
+            }
+            result = new FtpErrorException(response, command);
+            return false;
+        }
+
+        /// <summary>
+        /// カレントディレクトリから見たパスを、コマンドの引数として返します。
+        /// </summary>
+        /// <param name="path">引数にするパスを指定します。</param>
+        /// <returns>先頭に空白を付けた引数。カレントディレクトリ自身の場合は空の文字列です。</returns>
+        protected string PathArgument(IPath path)
+        {
+            if (path is DirectoryPath && path.Equals(session.CurrentPath)) { return string.Empty; }
+            if (path is FilePath && path.Parent.Equals(session.CurrentPath)) { return " " + path.Name; }
+            return " " + path.Path;
         }
 
         protected abstract bool ExecuteCore();

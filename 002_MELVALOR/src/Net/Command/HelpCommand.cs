@@ -13,6 +13,8 @@ namespace MELVALOR.Net.Command
 		/// 取得したコマンドのリストを返します。
 		/// </summary>
 		public string[] Lines { get { return m_lines; } }
+		private string[] m_lines;
+		private readonly string m_argument;
 
 		/// <summary>
 		/// HELPコマンドの引数を指定して生成します。
@@ -30,7 +32,7 @@ namespace MELVALOR.Net.Command
 		/// HELPコマンドを送信し、レスポンスからコマンドのリストを取得します。
 		/// </summary>
 		/// <returns>成功した場合はTrue、失敗した場合はFalse。</returns>
-		protected override bool ReadHelpReply() {
+		protected override bool ExecuteCore() {
 			string sendCommand = "HELP" + m_argument;
 			SendCommand(sendCommand);
 			if (response.Code != ReplyCode.HelpMessage) {

@@ -36,9 +36,9 @@ namespace MELVALOR.Net.Command
             string from_path, to_path;
 
             // コマンドを作成する
-            if (source.Parent.Equals(session.CurrentPath))
+            if (source.Parent.Equals(session.CurrentPath) && destination.Parent.Equals(session.CurrentPath))
             {
-                // 目的のパスがカレントディレクトリにある場合はファイル・フォルダ名だけを格納する
+                // 変更元と変更後のパスがカレントディレクトリにある場合はファイル・フォルダ名だけを格納する
                 from_path = source.Name;
                 to_path = destination.Name;
             }

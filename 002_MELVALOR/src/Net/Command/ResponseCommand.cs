@@ -9,6 +9,7 @@ namespace MELVALOR.Net.Command
 		/// 受け取ったメッセージを返します。
 		/// </summary>
 		public string Message { get { return m_message; } }
+		private string m_message;
 
 		public ResponseCommand() {
 		}
@@ -17,7 +18,7 @@ namespace MELVALOR.Net.Command
 		/// サーバーからのレスポンスを受け取ります。
 		/// </summary>
 		/// <returns>メッセージを取得できた場合はTrue。</returns>
-		protected override bool ExecuteCommand() {
+		protected override bool ExecuteCore() {
 			if (base.SendCommand(null)) {
 				m_message = response.Text;
 				return m_message != null;

@@ -29,5 +29,10 @@ namespace MELVALOR.Net.Command
             file = path;
             stream = output;
         }
+
+        protected override bool ExecuteCore()
+        {
+            return TransferData("RETR" + PathArgument(file), dataCommand, stream, false);
+        }
     }
 }

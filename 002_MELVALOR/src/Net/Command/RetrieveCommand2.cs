@@ -7,6 +7,8 @@ namespace MELVALOR.Net.Command
 	/// </summary>
 	internal partial class RetrieveCommand2 : FileCommand
 	{
+		private readonly DownloadStream m_download;
+
 		public RetrieveCommand2(DataCommand dataCommand, IPath path, DirectoryCache cache, DebugLogger logger) : base(path, cache, logger) {
 			m_download = new DownloadStream(dataCommand, path);
 			AddCommand(dataCommand);

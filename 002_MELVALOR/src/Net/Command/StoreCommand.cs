@@ -7,6 +7,8 @@ namespace MELVALOR.Net.Command
 	/// </summary>
 	internal partial class StoreCommand : FileCommand
 	{
+		private readonly UploadBuffer m_upload;
+
 		public StoreCommand(DataCommand dataCommand, string command, bool addSuffix, IPath path, DirectoryCache cache, DebugLogger logger) : base(path, cache, logger) {
 			if (addSuffix) {
 				m_upload = new UploadBuffer(dataCommand, command + "R", path);

@@ -30,5 +30,10 @@ namespace MELVALOR.Net.Command
             file = path;
             stream = input;
         }
+
+        protected override bool ExecuteCore()
+        {
+            return TransferData("STOR" + PathArgument(file), dataCommand, stream, true);
+        }
     }
 }

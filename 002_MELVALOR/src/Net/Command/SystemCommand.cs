@@ -14,12 +14,12 @@ namespace MELVALOR.Net.Command
 		public SystemCommand() {
 		}
 
-		protected override bool ReadSystemType() {
+		protected override bool ExecuteCore() {
 			string sendCommand = "SYST";
 			SendCommand(sendCommand);
 			switch (response.Code) {
 				case ReplyCode.SystemTypeReply:
-					m_systemType = response.GetMessageBody(215).Trim();
+					m_systemType = response.GetLine(215).Trim();
 					return true;
 				case ReplyCode.ResponseTimeout:
 					result = new FtpErrorException(response, sendCommand, "サーバーからのレスポンスがありませんでした。\r\n通信はタイムアウトしました。");

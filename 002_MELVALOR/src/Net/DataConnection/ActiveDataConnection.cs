@@ -14,6 +14,11 @@ namespace MELVALOR.Net.DataConnection
 		IPEndPoint m_endPoint;
 
 		/// <summary>
+		/// 待ち受けを行うTcpListener。
+		/// </summary>
+		TcpListener m_tcpListener;
+
+		/// <summary>
 		/// 待ち受けを行うエンドポイントを指定し、生成します。
 		/// </summary>
 		/// <param name="endPoint">待ち受けを行うエンドポイント</param>
@@ -26,7 +31,7 @@ namespace MELVALOR.Net.DataConnection
 		/// TcpListenerによる指定したポート、EndPointでの待ち受けを開始します。
 		/// </summary>
 		/// <returns>待ち受けを開始できた場合にTrue。</returns>
-		public override bool TryListen() {
+		public override bool Connect() {
 			m_tcpListener = new TcpListener(m_endPoint);
 			try {
 				m_tcpListener.Start();
@@ -41,7 +46,7 @@ namespace MELVALOR.Net.DataConnection
 		/// サーバーからの接続を待ちます。
 		/// </summary>
 		/// <returns>接続されるまで、スレッドはBlockされます。</returns>
-		protected override bool TryAccept() {
+		protected override bool Prepare() {
 			client = m_tcpListener.AcceptTcpClient();
 			m_tcpListener.Stop();
 			stream = client.GetStream();

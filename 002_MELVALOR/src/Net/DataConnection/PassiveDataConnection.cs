@@ -27,7 +27,7 @@ namespace MELVALOR.Net.DataConnection
 		/// 指定したEndPointへ接続します。
 		/// </summary>
 		/// <returns>接続できた場合にTrue。</returns>
-		public override bool TryConnect() {
+		public override bool Connect() {
 			client = new TcpClient();
 			try {
 				client.Connect(m_endPoint);
@@ -42,7 +42,7 @@ namespace MELVALOR.Net.DataConnection
 		/// 接続済みのフラグを立てます。
 		/// </summary>
 		/// <returns>無条件でTrueを返します。</returns>
-		protected override bool TryAcceptConnection() {
+		protected override bool Prepare() {
 			isConnected = true;
 			return true;
 		}
