@@ -888,7 +888,7 @@ ClosErr:
         Dim songshadow As String = GetINIValue("PNG", "SongShadow", "1", GetAppPath() & "NowTunes.ini")
         Dim albumshadow As String = GetINIValue("PNG", "AlbumShadow", "0", GetAppPath() & "NowTunes.ini")
         Dim artistshadow As String = GetINIValue("PNG", "ArtistShadow", "0", GetAppPath() & "NowTunes.ini")
-        Dim rateshadow As String
+        Dim rateshadow As String = GetINIValue("PNG", "RateShadow", "0", GetAppPath() & "NowTunes.ini")
         Dim songfontx As Long = CLng(GetINIValue("PNG", "SongX", "39", GetAppPath() & "NowTunes.ini"))
         Dim songfonty As Long = CLng(GetINIValue("PNG", "SongY", "9", GetAppPath() & "NowTunes.ini"))
         Dim songfontlen As Long = CLng(GetINIValue("PNG", "SongMax", "22", GetAppPath() & "NowTunes.ini"))
@@ -1711,7 +1711,7 @@ TickErr:
         End If
         HtmlNameText = GetINIValue("FTP", "HtmlName", "", GetAppPath() & "NowTunes.ini")
         If HtmlNameText <> "" Then
-            Process.Start(GetAppPath() & HtmlNameText)
+            Process.Start(BrowserStart(GetAppPath() & HtmlNameText))
         End If
     End Sub
 
@@ -1724,7 +1724,7 @@ TickErr:
         End If
         PlaylistNameText = GetINIValue("FTP", "PlaylistName", "", GetAppPath() & "NowTunes.ini")
         If PlaylistNameText <> "" Then
-            Process.Start(GetAppPath() & PlaylistNameText)
+            Process.Start(BrowserStart(GetAppPath() & PlaylistNameText))
         End If
     End Sub
 

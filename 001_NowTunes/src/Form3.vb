@@ -21,8 +21,8 @@ Public Class Form3
     ''' file, section or key when absent.
     ''' </summary>
     Public Declare Ansi Function WritePrivateProfileString Lib "kernel32" Alias "WritePrivateProfileStringA" ( _
-        ByRef lpApplicationName As String, ByRef lpKeyName As String, _
-        ByRef lpString As String, ByRef lpFileName As String) As Long
+        <MarshalAs(UnmanagedType.LPStr)> ByVal lpApplicationName As String, <MarshalAs(UnmanagedType.LPStr)> ByVal lpKeyName As String, _
+        <MarshalAs(UnmanagedType.LPStr)> ByVal lpString As String, <MarshalAs(UnmanagedType.LPStr)> ByVal lpFileName As String) As Long
 
     Public Sub New()
         MyBase.New()
