@@ -157,7 +157,6 @@ namespace MELVALOR.Tests
             {
                 second.ListCacheSharing(first);
                 Assert.Single(new MELVALOR.IO.DirectoryInfo(first, "/" + dir).GetFiles());
-                ConnectionTests.Log(second).Clear();
                 second.MessageLog.Clear();
                 Assert.Single(new MELVALOR.IO.DirectoryInfo(second, "/" + dir).GetFiles());
                 Assert.DoesNotContain(ConnectionTests.Log(second), m => m.StartsWith("LIST"));
