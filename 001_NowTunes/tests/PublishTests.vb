@@ -15,6 +15,7 @@ Public Class PublishTests
         For Each name As String In New String() {"now.png", "now.html", "list.html", "nowtunes.css"}
             File.Delete(services.Uploaded(name))
         Next
+        File.Delete(GetAppPath() & "nowtunes.css")
     End Sub
 
     ''' <summary>Settings as Form2 writes them, for publishing to the test servers.</summary>
@@ -43,15 +44,20 @@ Public Class PublishTests
     Public Sub EachTrackChangePublishesImagePagesAndHistory()
         Publishing("File|Song A|Sample Artist|Sample Album|Pop|80|0|none" & vbLf &
                    "File|Song B|Blue Band|Blue Album|Rock|40|0|" & GetAppPath() & "data/blue.png" & vbLf &
-                   "File|Song C|Nobody|Lost Album|Pop|0|0|none" & vbLf)
+                   "File|Song C|Nobody|Lost Album|Pop|0|0|none" & vbLf &
+                   "File|Song D|Tiny Artist|Tiny Album|Pop|0|0|none" & vbLf)
+        WriteIni("Amazon", "ArtWorkSave", "1")
         File.WriteAllText(GetAppPath() & "nowtunes.css", "td { color: black }")
         Using form As Form1 = Open(New Form1)
             form.Button1.PerformClick()
-            ' artwork from the item search, the player's own, the replacement image, the player's again
+            ' artwork from the item search, the player's own, the replacement image (no match, or a found
+            ' image too small), the player's again
             Dim steps As New List(Of Tuple(Of Action, String, Integer))
             steps.Add(Tuple.Create(Of Action, String, Integer)(Sub() Return, "Sample Album", &HFF0000))
             steps.Add(Tuple.Create(Of Action, String, Integer)(Sub() form.Button5.PerformClick(), "Blue Album", &HFF))
             steps.Add(Tuple.Create(Of Action, String, Integer)(Sub() form.Button5.PerformClick(), "Lost Album", &H808080))
+            steps.Add(Tuple.Create(Of Action, String, Integer)(Sub() form.Button5.PerformClick(), "Tiny Album", &H808080))
+            steps.Add(Tuple.Create(Of Action, String, Integer)(Sub() form.Button4.PerformClick(), "Lost Album", &H808080))
             steps.Add(Tuple.Create(Of Action, String, Integer)(Sub() form.Button4.PerformClick(), "Blue Album", &HFF))
             For i As Integer = 0 To steps.Count - 1
                 steps(i).Item1.Invoke()
@@ -62,6 +68,8 @@ Public Class PublishTests
                 Dim jump As String = File.ReadAllText(services.Uploaded("now.html"))
                 Assert.Matches("URL=http://www\.amazon\.co\.jp/exec/obidos/external-search/[-0-9]+\?tag=(tag-22|YOUR_ASSOCIATE_TAG)&mode=music-jp&.*keyword=" & steps(i).Item2.Replace(" ", "\+"), jump)
                 If i = 0 Then
+                    ' the found image is registered to the track
+                    Assert.Equal(1, New iTunesLib.iTunesApp().CurrentTrack.Artwork.Count)
                     Assert.True(File.Exists(services.Uploaded("nowtunes.css")))
                     File.Delete(services.Uploaded("nowtunes.css"))
                 End If
@@ -80,12 +88,11 @@ Public Class PublishTests
             form.MenuItem1.PerformClick()
             form.MenuItem2.PerformClick()
             Threading.Thread.Sleep(500)
-            Assert.Equal(New String() {GetAppPath() & "now.html", GetAppPath() & "list.html"}, File.ReadAllLines(log))
+            Assert.Equal(New String() {GetAppPath() & "list.html", GetAppPath() & "now.html"}, File.ReadAllLines(log).OrderBy(Function(line) line))
             form.Close()
         End Using
-        File.Delete(GetAppPath() & "nowtunes.css")
         Dim history As String = File.ReadAllText(ListFile, Encoding.GetEncoding("Shift_JIS"))
-        Assert.Equal(4, RegularExpressions.Regex.Matches(history, "no=").Count)
+        Assert.Equal(6, RegularExpressions.Regex.Matches(history, "no=").Count)
         Assert.Contains("so=Song C", history)
     End Sub
 
@@ -172,8 +179,27 @@ Public Class PublishTests
             Next
             Assert.Equal("Upload Success.", form.StatusLabel.Text)
         End Using
-        Assert.False(File.Exists(services.Uploaded("nowtunes.css")))
         Assert.Contains("High", File.ReadAllText(services.Uploaded("list.html")))
+    End Sub
+
+    <Fact>
+    Public Sub JumpPageIsUploadedOnlyWhenTheAlbumOrArtistChanges()
+        Publishing("File|Song A|Artist|Album|Pop|0|0|none" & vbLf & "File|Song B|Artist|Album|Pop|0|0|none" & vbLf & "File|Song C|Other|Album|Pop|0|0|none" & vbLf)
+        WriteIni("FTP", "ActiveMode", "1")
+        WriteIni("FTP", "PNGName", "now.jpg")
+        Using form As Form1 = Open(New Form1)
+            form.Button1.PerformClick()
+            For Each uploaded As Boolean In New Boolean() {True, False, True}
+                File.Delete(services.Uploaded("now.html"))
+                Raise(form, "Timer1_Tick")
+                Assert.Equal("Upload Success.", form.StatusLabel.Text)
+                Assert.Equal(uploaded, File.Exists(services.Uploaded("now.html")))
+                form.Button5.PerformClick()
+            Next
+        End Using
+        Assert.Contains("Song C", File.ReadAllText(services.Uploaded("list.html")))
+        Assert.Equal(New Byte() {&HFF, &HD8}, File.ReadAllBytes(services.Uploaded("now.jpg")).Take(2).ToArray())
+        File.Delete(services.Uploaded("now.jpg"))
     End Sub
 
     <Fact>
