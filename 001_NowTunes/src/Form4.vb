@@ -24,15 +24,17 @@ Public Class Form4
 
     Private Sub Form4_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim readString As String
+        Dim checks() As CheckBox = Rows()
+        Dim lists() As ComboBox = Items()
         For i As Integer = 0 To 6
-            Items()(i).Items.AddRange(Form1.playitemlist)
+            lists(i).Items.AddRange(Form1.playitemlist)
             readString = GetINIValue("Disp0" & i, "")
-            Rows()(i).Checked = readString = "1" Or (readString = "" And DefaultDisp(i) = 1)
+            checks(i).Checked = readString = "1" Or (readString = "" And DefaultDisp(i) = 1)
             readString = GetINIValue("Item0" & i, CStr(i))
             If IsNumeric(readString) AndAlso CLng(readString) >= 0 AndAlso CLng(readString) <= 6 Then
-                Items()(i).SelectedIndex = CInt(readString)
+                lists(i).SelectedIndex = CInt(readString)
             Else
-                Items()(i).SelectedIndex = i
+                lists(i).SelectedIndex = i
             End If
         Next
     End Sub
@@ -41,9 +43,11 @@ Public Class Form4
     ''' OK. Button1 carries DialogResult.OK, so the dialog closes after this handler.
     ''' </summary>
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
+        Dim checks() As CheckBox = Rows()
+        Dim lists() As ComboBox = Items()
         For i As Integer = 0 To 6
-            Form1.WritePrivateProfileString("PlayList", "Disp0" & i, IIf(Rows()(i).Checked, "1", "0"), GetAppPath() & "NowTunes.ini")
-            Form1.WritePrivateProfileString("PlayList", "Item0" & i, CStr(Items()(i).SelectedIndex), GetAppPath() & "NowTunes.ini")
+            Form1.WritePrivateProfileString("PlayList", "Disp0" & i, IIf(checks(i).Checked, "1", "0"), GetAppPath() & "NowTunes.ini")
+            Form1.WritePrivateProfileString("PlayList", "Item0" & i, CStr(lists(i).SelectedIndex), GetAppPath() & "NowTunes.ini")
         Next
     End Sub
 
