@@ -80,6 +80,38 @@ namespace MELVALOR.Tests
         }
 
         [Fact]
+        public void RepliesWithBlankLinesAndAQuotedFolderWithASpace()
+        {
+            // a server whose greeting holds an empty line and whose home folder's name holds a space
+            var listener = new TcpListener(IPAddress.Loopback, 0);
+            listener.Start();
+            var serverThread = new Thread(() =>
+            {
+                using (var connection = listener.AcceptTcpClient())
+                {
+                    var reader = new StreamReader(connection.GetStream());
+                    var writer = new StreamWriter(connection.GetStream()) { AutoFlush = true };
+                    writer.Write("220-Welcome\r\n\r\n220 ready\r\n");
+                    for (string line; (line = reader.ReadLine()) != null && !line.StartsWith("QUIT");)
+                        writer.Write(line.StartsWith("USER") ? "331 password\r\n" : line.StartsWith("PASS") ? "230 in\r\n"
+                            : line.StartsWith("PWD") ? "257 \"/my dir\" is the current directory\r\n" : "250 ok\r\n");
+                    writer.Write("221 bye\r\n");
+                }
+            }) { IsBackground = true };
+            serverThread.Start();
+            try
+            {
+                var client = new FtpClient(new BasicFtpLogon("u", "p"), IPAddress.Loopback, ((IPEndPoint)listener.LocalEndpoint).Port);
+                Assert.True(client.Connect());
+                // the client knows it is in "/my dir" already
+                Assert.True(new MELVALOR.IO.DirectoryInfo(client, "/my dir").Exists);
+                client.Close();
+                Assert.DoesNotContain(Log(client), m => m.StartsWith("CWD"));
+            }
+            finally { listener.Stop(); serverThread.Join(5000); }
+        }
+
+        [Fact]
         public void KeepAliveSendsNoOpWhileIdle()
         {
             var client = server.Client(ConnectionModes.Passive);
@@ -157,6 +189,7 @@ namespace MELVALOR.Tests
             string text = File.ReadAllText(logFile);
             File.Delete(logFile);
             Assert.Contains("Logging Start", text);
+            Assert.Contains("FileNameCharset  -> shift_jis", text);
             Assert.Contains("STOR counted.bin", text);
         }
     }

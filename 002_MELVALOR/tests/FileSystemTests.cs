@@ -54,11 +54,18 @@ namespace MELVALOR.Tests
                 File.Delete(source);
                 using (var stream = new MELVALOR.IO.FileInfo(client, "/" + dir + "/written.bin").OpenWrite())
                     stream.Write(Bytes, 0, Bytes.Length);
+                // closed, then disposed by using
+                using (var stream = new MELVALOR.IO.FileInfo(client, "/" + dir + "/closed.bin").OpenWrite())
+                {
+                    stream.Write(Bytes, 0, Bytes.Length);
+                    stream.Close();
+                }
             }
             finally { client.Close(); }
             Assert.Equal(Bytes, File.ReadAllBytes(Local(dir + "/stream.bin")));
             Assert.Equal(Bytes, File.ReadAllBytes(Local(dir + "/path.bin")));
             Assert.Equal(Bytes, File.ReadAllBytes(Local(dir + "/written.bin")));
+            Assert.Equal(Bytes, File.ReadAllBytes(Local(dir + "/closed.bin")));
         }
 
         [Theory, MemberData(nameof(Modes))]
@@ -75,6 +82,8 @@ namespace MELVALOR.Tests
                 file.WriteTo(memory);
                 Assert.Equal(Bytes, memory.ToArray());
 
+                // over a longer local file
+                File.WriteAllBytes(target, new byte[Bytes.Length + 100]);
                 file.WriteTo(target);
                 Assert.Equal(Bytes, File.ReadAllBytes(target));
                 Assert.Throws<IOException>(() => file.CopyTo(target));
@@ -133,6 +142,7 @@ namespace MELVALOR.Tests
                 var info = new MELVALOR.IO.DirectoryInfo(client, "/" + dir);
                 Assert.Equal(new[] { "a.txt", "b.log" }, info.GetFiles().Select(f => f.Name).OrderBy(n => n));
                 Assert.Equal(new[] { "a.txt" }, info.GetFiles("*.txt").Select(f => f.Name));
+                Assert.Empty(info.GetFiles("*.tx"));
                 Assert.Equal(new[] { "sub" }, info.GetDirectories().Select(d => d.Name));
                 Assert.Empty(info.GetDirectories("x*"));
                 Assert.Equal("/" + dir + "/sub/", info.GetDirectories()[0].FullName);
@@ -286,6 +296,10 @@ namespace MELVALOR.Tests
                 var gone = new MELVALOR.IO.FileInfo(client, "/" + dir + "/gone.txt");
                 gone.Delete();
                 Assert.False(gone.Exists);
+                // the error carries the server's own reply
+                var error = Assert.ThrowsAny<Exception>(() => gone.Delete());
+                Assert.Equal(550, error.GetType().GetField("ErrorNumber").GetValue(error));
+                Assert.Contains("No such file", (string)error.GetType().GetField("Description").GetValue(error));
                 var renamed = new MELVALOR.IO.FileInfo(client, "/" + dir + "/old.txt");
                 renamed.MoveTo("/" + dir + "/new.txt");
                 Assert.Equal("new.txt", renamed.Name);

@@ -18,8 +18,10 @@ namespace MELVALOR.Tests
                 "-rw-r--r--   1 owner    group          123 Jan  5 13:45 read me.txt\r\n" +
                 "lrwxrwxrwx   1 owner    group            7 Jan  5  2001 link -> target\r\n" +
                 "drwxr-xr-x   2 owner    group         4096 Jan  5  2001 .\r\n" +
+                "drwxrwxrwt   2 owner    group         4096 Jan  5  2001 tmp\r\n" +
+                "-rwsr-sr-T   1 owner    group          100 Jan  5  2001 su\r\n" +
                 "total 12\r\n");
-            Assert.Equal(3, datas.Length);
+            Assert.Equal(5, datas.Length);
             Assert.True(datas[0].IsDirectory);
             Assert.Equal("zend-guard", datas[0].Name);
             Assert.Equal(new DateTime(2006, 4, 10), datas[0].Date);
@@ -32,6 +34,9 @@ namespace MELVALOR.Tests
             Assert.Equal(13, datas[1].Date.Hour);
             Assert.True(datas[1].Date <= DateTime.Now.AddHours(1));
             Assert.Equal("link", datas[2].Name);
+            // sticky, setuid and setgid bits: s and t stand for x as well
+            Assert.Equal("777", datas[3].Permission.PermissionCode);
+            Assert.Equal("754", datas[4].Permission.PermissionCode);
         }
 
         [Fact]

@@ -13,15 +13,15 @@ namespace MELVALOR.IO
 		/// <summary>
 		/// バイトサイズあり月英単語
 		/// </summary>
-		private const string RegexTypeOne = @"(?<Permission>[ldrwx\-]{10}) +[^ ]+ +(?<User>[^ ]+) +(?<Group>[^ ]+) +(?<Length>[\d]+) +(?<Month>[\w]+) +(?<Day>[\d]+) +((?<Year>[\d]+)|(?<Hour>[\d]+):+(?<Minute>[\d]+)) +(?<Name>.+)";
+		private const string RegexTypeOne = @"(?<Permission>[ldrwxsStT\-]{10}) +[^ ]+ +(?<User>[^ ]+) +(?<Group>[^ ]+) +(?<Length>[\d]+) +(?<Month>[\w]+) +(?<Day>[\d]+) +((?<Year>[\d]+)|(?<Hour>[\d]+):+(?<Minute>[\d]+)) +(?<Name>.+)";
 		/// <summary>
 		/// バイトサイズなし月英単語
 		/// </summary>
-		private const string RegexTypeTwo = @"(?<Permission>[ldrwx\-]{10}) +[^ ]+ +(?<User>[^ ]+) +(?<Length>[\d]+) +(?<Month>[\w]+) +(?<Day>[\d]+) +((?<Year>[\d]+)|(?<Hour>[\d]+):+(?<Minute>[\d]+)) +(?<Name>.+)";
+		private const string RegexTypeTwo = @"(?<Permission>[ldrwxsStT\-]{10}) +[^ ]+ +(?<User>[^ ]+) +(?<Length>[\d]+) +(?<Month>[\w]+) +(?<Day>[\d]+) +((?<Year>[\d]+)|(?<Hour>[\d]+):+(?<Minute>[\d]+)) +(?<Name>.+)";
 		/// <summary>
 		/// バイトサイズあり月数字日本語
 		/// </summary>
-		private const string RegexTypeThree = @"(?<Permission>[ldrwx\-]{10}) +[^ ]+ +(?<User>[^ ]+) +(?<Group>[^ ]+) +(?<Length>[\d]+) +(?<Month>[\d]+)月 +(?<Day>[\d]+)日 +((?<Year>[\d]+)|(?<Hour>[\d]+):+(?<Minute>[\d]+)) +(?<Name>.+)";
+		private const string RegexTypeThree = @"(?<Permission>[ldrwxsStT\-]{10}) +[^ ]+ +(?<User>[^ ]+) +(?<Group>[^ ]+) +(?<Length>[\d]+) +(?<Month>[\d]+)月 +(?<Day>[\d]+)日 +((?<Year>[\d]+)|(?<Hour>[\d]+):+(?<Minute>[\d]+)) +(?<Name>.+)";
 		/// <summary>
 		/// 年の表記がなく、ファイルの日付が現在よりもこの分数以上進んでいた場合、エラーではなく、一年前のデータとして扱われます。
 		/// </summary>
@@ -119,9 +119,9 @@ namespace MELVALOR.IO
                 GroupPermission = permission.Substring( 4, 3 );
                 OtherPermission = permission.Substring( 7, 3 );
 
-                PermissionFlag User = ( PermissionFlag )( ( OwnerPermission[ 0 ] == 'r' ? 4 : 0 ) + ( OwnerPermission[ 1 ] == 'w' ? 2 : 0 ) + ( OwnerPermission[ 2 ] == 'x' ? 1 : 0 ) );
-                PermissionFlag Group = ( PermissionFlag )( ( GroupPermission[ 0 ] == 'r' ? 4 : 0 ) + ( GroupPermission[ 1 ] == 'w' ? 2 : 0 ) + ( GroupPermission[ 2 ] == 'x' ? 1 : 0 ) );
-                PermissionFlag Other = ( PermissionFlag )( ( OtherPermission[ 0 ] == 'r' ? 4 : 0 ) + ( OtherPermission[ 1 ] == 'w' ? 2 : 0 ) + ( OtherPermission[ 2 ] == 'x' ? 1 : 0 ) );
+                PermissionFlag User = ( PermissionFlag )( ( OwnerPermission[ 0 ] == 'r' ? 4 : 0 ) + ( OwnerPermission[ 1 ] == 'w' ? 2 : 0 ) + ( "xst".IndexOf( OwnerPermission[ 2 ] ) != -1 ? 1 : 0 ) );
+                PermissionFlag Group = ( PermissionFlag )( ( GroupPermission[ 0 ] == 'r' ? 4 : 0 ) + ( GroupPermission[ 1 ] == 'w' ? 2 : 0 ) + ( "xst".IndexOf( GroupPermission[ 2 ] ) != -1 ? 1 : 0 ) );
+                PermissionFlag Other = ( PermissionFlag )( ( OtherPermission[ 0 ] == 'r' ? 4 : 0 ) + ( OtherPermission[ 1 ] == 'w' ? 2 : 0 ) + ( "xst".IndexOf( OtherPermission[ 2 ] ) != -1 ? 1 : 0 ) );
                 Data.Permission = new Permission( User, Group, Other );
                 Data.OwnerUser = Info.Groups[ "User" ].Value;
                 Data.OwnerGroup = Info.Groups[ "Group" ].Value;

@@ -144,7 +144,7 @@ namespace MELVALOR.IO
 						break;
 				}
 			}
-			return new Regex( pattern );
+			return new Regex( "^" + pattern + "$" );
 		}
 	}
 	/// <summary>
@@ -652,9 +652,8 @@ namespace MELVALOR.IO
 		/// <param name="path"></param>
 		public void WriteTo( string path ) {
 			System.IO.FileInfo Info = new global::System.IO.FileInfo( path );
-			global::System.IO.Stream stream = Info.OpenWrite();
-			this.WriteTo( stream );
-			stream.Close();
+			using ( global::System.IO.Stream stream = Info.Open( global::System.IO.FileMode.Create, global::System.IO.FileAccess.Write ) )
+				this.WriteTo( stream );
 		}
 		/// <summary>
 		/// 指定したStreamを読み込む
@@ -672,9 +671,8 @@ namespace MELVALOR.IO
 		public void ReadFrom( string path ) {
 			System.IO.FileInfo Info = new global::System.IO.FileInfo( path );
 			if ( Info.Exists ) {
-				global::System.IO.Stream stream = Info.OpenRead();
-				this.ReadFrom( stream );
-				stream.Close();
+				using ( global::System.IO.Stream stream = Info.OpenRead() )
+					this.ReadFrom( stream );
 			}
 		}
 	}
@@ -806,6 +804,7 @@ namespace MELVALOR.IO
 				global::System.IO.MemoryStream TargetStream = new global::System.IO.MemoryStream();
 				innerStream.WriteTo( TargetStream );
 				TargetStream.Position = 0;
+				this.canWrite = false;
 				innerFile.ReadFrom0( TargetStream );
 			}
 			innerStream.Close();

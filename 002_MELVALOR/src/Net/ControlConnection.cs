@@ -122,6 +122,7 @@ namespace MELVALOR.Net {
 				_Socket.Connect(_Address);
 			}
 			catch(SocketException) {
+				_Socket.Close();
 				throw new ServerConnectException();
 			}
 
@@ -146,10 +147,8 @@ namespace MELVALOR.Net {
 		public void CloseSocket() {
 			//まず閉じてOSにメモリ開放発行
 			if(_Socket != null) {
-				if(_Socket.Connected	== true) {
-					_Socket.Close();
-					_Socket = null;
-				}
+				_Socket.Close();
+				_Socket = null;
 			}
 		}
 		

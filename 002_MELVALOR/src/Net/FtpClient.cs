@@ -146,7 +146,7 @@ namespace MELVALOR.Net {
 		/// FTPサーバー上でのファイル名のエンコーディング方式を取得または設定する
 		/// </summary>
 		public string FileNameCharset {
-			get {return _DefaultCommandEncoding.BodyName;}
+			get {return _DefaultCommandEncoding.WebName;}
 			set {
 				_DefaultCommandEncoding = Encoding.GetEncoding(value);
 
@@ -609,7 +609,10 @@ namespace MELVALOR.Net {
 		//Keep-Aliveメッセージ送信
 		private void SendNoOp() {
 			NoOpCommand command = new NoOpCommand();
-			this._ConnectionHandler.Submit(command);
+			//Closeで解放済みなら送信しない
+			ControlConnection handler = this._ConnectionHandler;
+			if(handler != null)
+				handler.Submit(command);
 		}
 
 		private readonly object _Lock;

@@ -24,7 +24,7 @@ namespace MELVALOR.Net {
 		internal FtpErrorException(FtpResponse Sender , string Reponse) : base("予期せぬエラーが発生しました(code = " + Sender.Code + ")\r\n" + Reponse + "\r\n" + Sender.GetLine((int)Sender.Code)) {
 			ErrorCode		= Sender.Code;
 			Detail			= Reponse;
-			Description		= Sender.GetLine(ErrorNumber);
+			Description		= Sender.GetLine((int)ErrorCode);
 			ErrorNumber		= (int)ErrorCode;
 		}
 
@@ -37,7 +37,7 @@ namespace MELVALOR.Net {
 		internal FtpErrorException(FtpResponse Sender , string Reponse , string Message) : base(Message) {
 			ErrorCode		= Sender.Code;
 			Detail			= Reponse;
-			Description		= Sender.GetLine(ErrorNumber);
+			Description		= Sender.GetLine((int)ErrorCode);
 			ErrorNumber		= (int)ErrorCode;
 		}
 

@@ -75,7 +75,7 @@ namespace MELVALOR.Net
         public PortEntry(int StartPort, int EndPort)
         {
             if (EndPort < StartPort || StartPort < 1
-                || 65536 < EndPort)
+                || 65535 < EndPort)
             {
                 throw new Exception("接続待ちポートの設定が不適切です");
             }

@@ -203,7 +203,7 @@ namespace MELVALOR.PathString
         #region Objectの基底クラスの継承元
         public override bool Equals(object obj)
         {
-            return this.PathName.Equals(((DirectoryPath)obj).PathName);
+            return obj is DirectoryPath && this.PathName.Equals(((DirectoryPath)obj).PathName);
         }
 
         public override int GetHashCode()

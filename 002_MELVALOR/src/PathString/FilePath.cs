@@ -77,7 +77,7 @@ namespace MELVALOR.PathString
             // 最後がスラッシュの場合、ファイルではなくディレクトリのパスの為、除外。
             if (buffer.EndsWith(Path.DirectorySeparatorChar.ToString()))
             {
-                return;
+                throw new ArgumentException("ファイルのパスではありません", "pathString");
             }
 
             // パスの始まりに必要な文字が足りない場合に追加する。
@@ -113,7 +113,7 @@ namespace MELVALOR.PathString
         #region Objectの基底クラスの継承元
         public override bool Equals(object obj)
         {
-            return this.PathName.Equals(((FilePath)obj).PathName);
+            return obj is FilePath && this.PathName.Equals(((FilePath)obj).PathName);
         }
 
         public override int GetHashCode()

@@ -140,6 +140,9 @@ namespace MELVALOR.Net.Command
             {
                 string s = sr.ReadLine();
 
+                // 空行が続いた場合は、格納するデータがないので読み飛ばす
+                if (s.Length == 0 && dt.Length == 0) { continue; }
+
                 if (s.Length == 0)
                 {
                     // バッファに格納する値を作成する

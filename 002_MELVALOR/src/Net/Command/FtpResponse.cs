@@ -123,8 +123,8 @@ namespace MELVALOR.Net.Command
                     continues = true;
                 }
 
-                // サーバーからの応答の本文を取得する
-                string body = line.Substring(4);
+                // サーバーからの応答の本文を取得する（コードのない行は行全体が本文）
+                string body = IsNumeric(line, 0, 3) ? line.Substring(4) : line;
 
                 // 同じコードの行がなければ新しく格納する
                 ResponseLine on = new ResponseLine(lineCode);

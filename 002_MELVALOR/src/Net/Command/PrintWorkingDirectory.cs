@@ -21,10 +21,10 @@ namespace MELVALOR.Net.Command
             {
                 case (ReplyCode)257:
                     {
-                        // カレントディレクトリを表すフォルダパスを作成します
-                        string[] parts = response.Text.Split(' ');
+                        // カレントディレクトリを表すフォルダパスを、"で囲まれた部分から作成します
+                        string[] parts = response.Text.Split('"');
 
-                        if (1 <= parts.Length)
+                        if (2 <= parts.Length)
                         {
                             string s = parts[1];
                             if (s.StartsWith("\""))

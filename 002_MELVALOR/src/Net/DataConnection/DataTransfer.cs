@@ -166,7 +166,10 @@ namespace MELVALOR.Net.DataConnection {
 		/// <param name="timeout">タイムアウト秒数</param>
 		/// <returns>処理成否</returns>
 		public bool Receive(Stream outputstream,int timeout) {
-			Prepare();
+			if(!Prepare() || !isConnected) {
+				Disconnect();
+				return false;
+			}
 			if(isConnected) {
 				//進捗状況割り込み用
 				DateTime updatetime = DateTime.MinValue;
@@ -184,9 +187,12 @@ namespace MELVALOR.Net.DataConnection {
 				while(true) {
 					try {
 						readlength = stream.Read(buf,0,buf.Length);
+
+						//書き出し先へ転送
+						outputstream.Write(buf,0,readlength);
 					}
 					catch {
-						//通信異常
+						//通信異常、または書き出し先の異常
 						Disconnect();
 
 						outputstream.Flush();
@@ -196,8 +202,6 @@ namespace MELVALOR.Net.DataConnection {
 					if(readlength == 0)	
 						break;
 
-					//書き出し先へ転送
-					outputstream.Write(buf,0,readlength);
 					donebytes += readlength;
 
 					//進捗通知が必要かどうか
@@ -235,7 +239,10 @@ namespace MELVALOR.Net.DataConnection {
 		/// <param name="timeout">タイムアウト秒数</param>
 		/// <returns>処理成否</returns>
 		public bool Send(Stream inputstream,int timeout) {
-			Prepare();
+			if(!Prepare() || !isConnected) {
+				Disconnect();
+				return false;
+			}
 			if(isConnected) {
 				//進捗状況割り込み用
 				DateTime updatetime = DateTime.MinValue;
@@ -250,14 +257,15 @@ namespace MELVALOR.Net.DataConnection {
 				byte[] buf = new byte[_SendBufferSize];
 
 				while(true) {
-					int readlength = inputstream.Read(buf,0,buf.Length);
-					if(readlength == 0)	
-						break;
-
+					int readlength;
 					try {
+						readlength = inputstream.Read(buf,0,buf.Length);
+						if(readlength == 0)	
+							break;
+
 						stream.Write(buf,0,readlength);
 					} catch {
-						//通信異常
+						//通信異常、または読み込み元の異常
 						Disconnect();
 
 						return false;

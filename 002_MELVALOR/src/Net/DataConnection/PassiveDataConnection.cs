@@ -32,6 +32,8 @@ namespace MELVALOR.Net.DataConnection
 			try {
 				client.Connect(m_endPoint);
 			} catch {
+				client.Close();
+				client = null;
 				return false;
 			}
 			stream = client.GetStream();
