@@ -76,7 +76,7 @@ Public Class Form1
     Public Declare Function WritePrivateProfileString Lib "kernel32" Alias "WritePrivateProfileStringA" _
                 (ByVal lpApplicationName As String, _
                  ByVal lpKeyName As String, ByVal lpString As String, _
-                 ByVal lpFileName As String) As Int64
+                 ByVal lpFileName As String) As Int32
 
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         On Error GoTo ButtonErr
@@ -163,7 +163,7 @@ ButtonErr:
         Dim compilation As Boolean = iITrack.Compilation
         Dim genre As String = iITrack.Genre
         If Not Me.Visible Then
-            NotifyIcon1.Text = newsong0 & " - " & newsinger0
+            NotifyIcon1.Text = Strings.Left(newsong0 & " - " & newsinger0, 63)
         End If
         Dim nalbum0, nsinger0, nsong0 As String
         nalbum0 = Replace(newalbum0, "&", " ")
@@ -241,7 +241,7 @@ ButtonErr:
                         If amzEnd > 0 Then
                             amzSinger = amzbuffer.Substring(amzStart + 23, amzEnd - (amzStart + 23))
                             amzSinger = amzSinger.Replace("&amp;", "&")
-                            If nsinger0.Substring(0, 1) <> amzSinger.Substring(0, 1) Then
+                            If Strings.Left(nsinger0, 1) <> Strings.Left(amzSinger, 1) Then
                                 artistmatch = True
                             End If
                         End If
@@ -404,6 +404,7 @@ PicErr:
             Else
                 artflg = False
             End If
+            Resume Finished
         End If
 Finished:
         On Error GoTo TickErr
@@ -862,7 +863,7 @@ ButtonErr:
 
     Public Function GetINIValue(ByVal Section As String, ByVal KEY As String, ByVal Def As String, ByVal ININame As String) As String
         Dim temp As UInt32
-        Dim rStr As New System.Text.StringBuilder(256)
+        Dim rStr As New System.Text.StringBuilder(1024)
         temp = GetPrivateProfileString(Section, KEY, Def, rStr, Convert.ToUInt32(rStr.Capacity), ININame)
         GetINIValue = rStr.ToString
     End Function
@@ -938,6 +939,7 @@ ClosErr:
             Dim strSingerNameText As String
             Dim strAlbumNameText As String
             Dim strRateNameText As String
+            If PictureBox1.Image IsNot Nothing Then PictureBox1.Image.Dispose()
             PictureBox1.Image = Image.FromFile(pngfname)
             Dim gra As Graphics = Graphics.FromImage(PictureBox1.Image)
             If songname <> "" And songdisp = 1 Then
@@ -1041,9 +1043,9 @@ ClosErr:
                         End If
                     End If
                 End If
-                gra.Dispose()
                 PictureBox1.Invalidate()
             End If
+            gra.Dispose()
         End If
         DrawPngPicture = True
     End Function
@@ -1888,16 +1890,16 @@ ButtonErr:
         'Expect100Continueプロパティをfalseに設定してHTTP 100 Continueを使用しないようにする
         webReq.ServicePoint.Expect100Continue = False
 
-        'データをPOST送信するためのStreamを取得
-        Dim newStream As System.IO.Stream = webReq.GetRequestStream()
-        'データを書き込む
-        newStream.Write(byteArray, 0, byteArray.Length)
-        'Streamを閉じる
-        newStream.Close()
-
         Dim st As System.IO.Stream = Nothing
         Dim responce As System.Net.HttpWebResponse = Nothing
         Try
+            'データをPOST送信するためのStreamを取得
+            Dim newStream As System.IO.Stream = webReq.GetRequestStream()
+            'データを書き込む
+            newStream.Write(byteArray, 0, byteArray.Length)
+            'Streamを閉じる
+            newStream.Close()
+
             responce = CType(webReq.GetResponse(), System.Net.HttpWebResponse)
             st = responce.GetResponseStream()
         Catch ex As System.Exception

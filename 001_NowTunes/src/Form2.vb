@@ -14,7 +14,7 @@ Public Class Form2
     ''' represent do not survive a save and reload.
     ''' </summary>
     Public Declare Ansi Function GetPrivateProfileString Lib "kernel32" Alias "GetPrivateProfileStringA" (<MarshalAs(UnmanagedType.LPStr)> ByVal lpApplicationName As String, <MarshalAs(UnmanagedType.LPStr)> ByVal lpKeyName As String, <MarshalAs(UnmanagedType.LPStr)> ByVal lpDefault As String, <MarshalAs(UnmanagedType.LPStr)> ByVal lpReturnedString As StringBuilder, ByVal nSize As UInteger, <MarshalAs(UnmanagedType.LPStr)> ByVal lpFileName As String) As UInteger
-    Public Declare Function WritePrivateProfileString Lib "kernel32" Alias "WritePrivateProfileStringA" (<MarshalAs(UnmanagedType.LPStr)> ByVal lpApplicationName As String, <MarshalAs(UnmanagedType.LPStr)> ByVal lpKeyName As String, <MarshalAs(UnmanagedType.LPStr)> ByVal lpString As String, <MarshalAs(UnmanagedType.LPStr)> ByVal lpFileName As String) As Long
+    Public Declare Function WritePrivateProfileString Lib "kernel32" Alias "WritePrivateProfileStringA" (<MarshalAs(UnmanagedType.LPStr)> ByVal lpApplicationName As String, <MarshalAs(UnmanagedType.LPStr)> ByVal lpKeyName As String, <MarshalAs(UnmanagedType.LPStr)> ByVal lpString As String, <MarshalAs(UnmanagedType.LPStr)> ByVal lpFileName As String) As Integer
 
     ''' <summary>
     ''' Button1 carries DialogResult.OK, so the dialog closes after this handler. Every key is
@@ -294,9 +294,9 @@ Public Class Form2
     ''' Returns Def when the section or key is absent.
     ''' </summary>
     Function GetINIValue(ByVal Section As String, ByVal KEY As String, ByVal Def As String, ByVal ININame As String) As String
-        ' Values longer than 255 characters come back cut short, because the buffer holds 256
-        ' including the terminator.
-        Dim sb As New StringBuilder(256)
+        ' Values longer than 1023 characters come back cut short, because the buffer holds 1024
+        ' including the terminator. A protected password takes some 300.
+        Dim sb As New StringBuilder(1024)
         Dim Ret As UInteger
         Ret = GetPrivateProfileString(Section, KEY, Def, sb, Convert.ToUInt32(sb.Capacity), ININame)
         Return sb.ToString()

@@ -4,8 +4,11 @@
 ''' </summary>
 Module Module1
 
-    ' An encoded password starts with this mark, so a plain one typed into the INI is told apart.
-    Private Const EncodedMark As String = "#NT#"
+    ' An encoded password starts with this mark, so a plain one typed into the INI is told apart. The
+    ' rest is the password protected for the current user (ProtectedData), with the key as entropy.
+    Private Const EncodedMark As String = "#NTP#"
+    ' Earlier builds stored the password XORed with the key under this mark; it is still read.
+    Private Const XorMark As String = "#NT#"
 
     ''' <summary>
     ''' The program's folder with its trailing separator. Callers append a file name.
@@ -15,23 +18,28 @@ Module Module1
     End Function
 
     ''' <summary>
-    ''' Encodes a plain password with the key. An empty or already encoded value comes back unchanged.
+    ''' Encodes a plain password, or one in the earlier form, for the current user with the key. An
+    ''' empty or already encoded value comes back unchanged.
     ''' </summary>
     Public Function EncodePassword(ByVal text As String, ByVal key As String) As String
         If text = "" OrElse text.StartsWith(EncodedMark) Then
             Return text
         End If
-        Return EncodedMark & Convert.ToBase64String(XorKey(System.Text.Encoding.UTF8.GetBytes(text), key))
+        Dim data() As Byte = System.Text.Encoding.UTF8.GetBytes(DecodePassword(text, key))
+        Return EncodedMark & Convert.ToBase64String(ProtectedData.Protect(data, System.Text.Encoding.UTF8.GetBytes(key), DataProtectionScope.CurrentUser))
     End Function
 
     ''' <summary>
     ''' Returns the plain text of an encoded password. A plain value comes back as it is.
     ''' </summary>
     Public Function DecodePassword(ByVal text As String, ByVal key As String) As String
-        If Not text.StartsWith(EncodedMark) Then
+        If text.StartsWith(EncodedMark) Then
+            Return System.Text.Encoding.UTF8.GetString(ProtectedData.Unprotect(Convert.FromBase64String(text.Substring(EncodedMark.Length)), System.Text.Encoding.UTF8.GetBytes(key), DataProtectionScope.CurrentUser))
+        End If
+        If Not text.StartsWith(XorMark) Then
             Return text
         End If
-        Return System.Text.Encoding.UTF8.GetString(XorKey(Convert.FromBase64String(text.Substring(EncodedMark.Length)), key))
+        Return System.Text.Encoding.UTF8.GetString(XorKey(Convert.FromBase64String(text.Substring(XorMark.Length)), key))
     End Function
 
     ''' <summary>

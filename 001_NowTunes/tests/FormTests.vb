@@ -43,7 +43,13 @@ Public Class FormTests
             Assert.NotEqual(text, encoded)
             Assert.Equal(encoded, EncodePassword(encoded, "__NowTunes"))
             Assert.Equal(text, DecodePassword(encoded, "__NowTunes"))
+            ' protected for this user: the key alone does not open it
+            Dim stored() As Byte = Convert.FromBase64String(encoded.Substring(encoded.LastIndexOf("#"c) + 1))
+            Assert.Equal(text, System.Text.Encoding.UTF8.GetString(System.Security.Cryptography.ProtectedData.Unprotect(stored, System.Text.Encoding.UTF8.GetBytes("__NowTunes"), System.Security.Cryptography.DataProtectionScope.CurrentUser)))
         Next
+        ' a password stored by an earlier build is read, and stored again protected
+        Assert.Equal("secret", DecodePassword("#NT#LDotHRIg", "__NowTunes"))
+        Assert.Equal("secret", DecodePassword(EncodePassword("#NT#LDotHRIg", "__NowTunes"), "__NowTunes"))
         Assert.Equal("plain", DecodePassword("plain", "__NowTunes"))
         Assert.Equal("", EncodePassword("", "__NowTunes"))
     End Sub
@@ -129,6 +135,18 @@ Public Class FormTests
                 Assert.Equal(FormWindowState.Normal, form.WindowState)
                 Assert.False(form.NotifyIcon1.Visible)
             Next
+        End Using
+        ' in the tray, a track whose title and artist pass the tip's 63 letters is still taken
+        Fresh("File|" & New String("t"c, 50) & "|" & New String("a"c, 20) & "|Album|Pop|0|0|none")
+        WriteIni("FTP", "FTPUse", "0")
+        WriteIni("Amazon", "ArtWorkGet", "0")
+        Using form As Form1 = Open(New Form1)
+            form.WindowState = FormWindowState.Minimized
+            Pump()
+            form.MenuItem8.PerformClick()
+            Raise(form, "Timer1_Tick")
+            Assert.Equal(1, Form1.list_count)
+            Assert.StartsWith(New String("t"c, 50) & " - a", form.NotifyIcon1.Text)
         End Using
     End Sub
 

@@ -204,13 +204,18 @@ Public Class PublishTests
 
     <Fact>
     Public Sub UnreachableServerIsReportedAndTheNextChangeUploadsOnceItIsBack()
-        Publishing("File|Song A|Artist|Album A|Pop|0|0|none" & vbLf & "File|Song B|Artist|Album B|Pop|0|0|none" & vbLf)
+        Publishing("File|Song A|Artist|Album A|Pop|0|0|" & GetAppPath() & "data/blue.png" & vbLf & "File|Song B|Artist|Album B|Pop|0|0|none" & vbLf)
+        WriteIni("PNG", "ArtworkReplace", "0")
         services.StopFtp()
+        ' the player's artwork cannot be saved either
+        File.Delete(GetAppPath() & "__aw.png")
+        Directory.CreateDirectory(GetAppPath() & "__aw.png")
         Try
             Using form As Form1 = Open(New Form1)
                 form.Button1.PerformClick()
                 Raise(form, "Timer1_Tick")
                 Assert.Equal("ftp接続エラー", form.StatusLabel.Text)
+                Directory.Delete(GetAppPath() & "__aw.png")
                 services.StartFtp()
                 form.Button5.PerformClick()
                 ' the retry waits four ticks
@@ -221,6 +226,7 @@ Public Class PublishTests
             End Using
         Finally
             services.StartFtp()
+            If Directory.Exists(GetAppPath() & "__aw.png") Then Directory.Delete(GetAppPath() & "__aw.png")
         End Try
         Assert.Contains("Song B", File.ReadAllText(services.Uploaded("list.html")))
     End Sub
@@ -239,6 +245,17 @@ Public Class PublishTests
             form.Button5.PerformClick()
             Raise(form, "Timer1_Tick")
             Assert.Equal("Twitterへの送信に失敗しました。", AnswerMessage(Sub() form.Button6.PerformClick(), DialogResult.OK))
+            ' no way to the server
+            Dim proxy As Net.IWebProxy = Net.WebRequest.DefaultWebProxy
+            Dim closed As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+            closed.Start()
+            closed.Stop()
+            Net.WebRequest.DefaultWebProxy = New Net.WebProxy("http://127.0.0.1:" & CType(closed.LocalEndpoint, Net.IPEndPoint).Port)
+            Try
+                Assert.Equal("Twitterへの送信に失敗しました。", AnswerMessage(Sub() form.Button6.PerformClick(), DialogResult.OK))
+            Finally
+                Net.WebRequest.DefaultWebProxy = proxy
+            End Try
         End Using
         Assert.Equal(New String() {"nowtunes" & vbTab & "NowTunes : Sample Album / Sample Artist"}, File.ReadAllLines(Path.Combine(services.WebData, "statuses.txt")))
     End Sub

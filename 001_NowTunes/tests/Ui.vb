@@ -22,8 +22,8 @@ Friend Module Ui
     End Sub
 
     Public Function ReadIni(ByVal section As String, ByVal key As String) As String
-        Dim sb As New System.Text.StringBuilder(256)
-        Form1.GetPrivateProfileString(section, key, "<none>", sb, 256UI, IniFile)
+        Dim sb As New System.Text.StringBuilder(1024)
+        Form1.GetPrivateProfileString(section, key, "<none>", sb, 1024UI, IniFile)
         Return sb.ToString()
     End Function
 
