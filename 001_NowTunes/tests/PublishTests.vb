@@ -215,7 +215,6 @@ Public Class PublishTests
                 form.Button1.PerformClick()
                 Raise(form, "Timer1_Tick")
                 Assert.Equal("ftp接続エラー", form.StatusLabel.Text)
-                Directory.Delete(GetAppPath() & "__aw.png")
                 services.StartFtp()
                 form.Button5.PerformClick()
                 ' the retry waits four ticks
@@ -247,10 +246,7 @@ Public Class PublishTests
             Assert.Equal("Twitterへの送信に失敗しました。", AnswerMessage(Sub() form.Button6.PerformClick(), DialogResult.OK))
             ' no way to the server
             Dim proxy As Net.IWebProxy = Net.WebRequest.DefaultWebProxy
-            Dim closed As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
-            closed.Start()
-            closed.Stop()
-            Net.WebRequest.DefaultWebProxy = New Net.WebProxy("http://127.0.0.1:" & CType(closed.LocalEndpoint, Net.IPEndPoint).Port)
+            Net.WebRequest.DefaultWebProxy = New Net.WebProxy("http://127.0.0.1:" & Services.FreePort())
             Try
                 Assert.Equal("Twitterへの送信に失敗しました。", AnswerMessage(Sub() form.Button6.PerformClick(), DialogResult.OK))
             Finally

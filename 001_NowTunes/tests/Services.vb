@@ -22,13 +22,19 @@ Public NotInheritable Class Services
             IO.File.Copy(file, WebData & file.Substring((GetAppPath() & "data/web").Length))
         Next
         StartFtp()
+        Dim port As Integer = FreePort()
+        web = Run("""" & Stubs & "webservices/webservices.py"" " & port & " """ & WebData & """", port)
+        WebRequest.DefaultWebProxy = New WebProxy("http://127.0.0.1:" & port)
+    End Sub
+
+    ''' <summary>A loopback port that nothing listens on.</summary>
+    Public Shared Function FreePort() As Integer
         Dim listener As New TcpListener(IPAddress.Loopback, 0)
         listener.Start()
         Dim port As Integer = CType(listener.LocalEndpoint, IPEndPoint).Port
         listener.Stop()
-        web = Run("""" & Stubs & "webservices/webservices.py"" " & port & " """ & WebData & """", port)
-        WebRequest.DefaultWebProxy = New WebProxy("http://127.0.0.1:" & port)
-    End Sub
+        Return port
+    End Function
 
     Private Shared Function Run(ByVal arguments As String, ByVal port As Integer) As Process
         Dim server As Process = Process.Start(New ProcessStartInfo("/usr/bin/python3", arguments) With {.UseShellExecute = False, .RedirectStandardError = True})
