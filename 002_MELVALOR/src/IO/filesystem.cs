@@ -361,7 +361,7 @@ namespace MELVALOR.IO
 		/// ディレクトリを作成します。
 		/// </summary>
 		private void Create() {
-			Run( FtpClient.Builder.CreateFileInfoCommand( directoryPath.Parent3 ), new Net.Command.a.MakeDirectory( directoryPath ) );
+			Run( FtpClient.Builder.CreateFileInfoCommand( directoryPath.Parent3 ), new MakeDirectory( directoryPath ) );
 			existsCache.SetExists( true );
 		}
 		/// <summary>
@@ -555,7 +555,7 @@ namespace MELVALOR.IO
 		/// <param name="stream">書き込み先</param>
 		internal void WriteTo0( global::System.IO.Stream stream ) {
 			DataCommand data = FtpClient.Builder.CreateTransferCommand();
-			Run( FtpClient.Builder.CreateFileInfoCommand( filePath.Parent2 ), new Net.Command.c.TransferTypeCommand( transferType ), data, new RetrieveCommand( data, filePath, stream ) );
+			Run( FtpClient.Builder.CreateFileInfoCommand( filePath.Parent2 ), new TransferTypeCommand( transferType ), data, new RetrieveCommand( data, filePath, stream ) );
 		}
 		/// <summary>
 		/// 指定したStreamの内容をファイルとしてアップロードする
@@ -563,7 +563,7 @@ namespace MELVALOR.IO
 		/// <param name="stream">読み込み元</param>
 		internal void ReadFrom0( global::System.IO.Stream stream ) {
 			DataCommand data = FtpClient.Builder.CreateTransferCommand();
-			Run( FtpClient.Builder.CreateFileInfoCommand( filePath.Parent2 ), new Net.Command.c.TransferTypeCommand( transferType ), data, new StoreCommand2( data, filePath, stream ) );
+			Run( FtpClient.Builder.CreateFileInfoCommand( filePath.Parent2 ), new TransferTypeCommand( transferType ), data, new StoreCommand2( data, filePath, stream ) );
 			Refresh();
 		}
 		/// <summary>

@@ -490,7 +490,7 @@ namespace MELVALOR.Net {
 			if(_Connected) {
 				//切断命令の送受信
 				try {
-					Command.b.ExitCommand message = new Command.b.ExitCommand(this._ServerLogon);
+					ExitCommand message = new ExitCommand(this._ServerLogon);
 					this._ConnectionHandler.Submit(message);
 				} catch(Exception) {
 				}

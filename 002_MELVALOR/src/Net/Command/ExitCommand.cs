@@ -1,4 +1,4 @@
-namespace MELVALOR.Net.Command.b
+namespace MELVALOR.Net.Command
 {
     /// <summary>
     /// サーバーからのログアウトを行うコマンドを扱うクラスです。

@@ -1,4 +1,4 @@
-namespace MELVALOR.Net.Command.c
+namespace MELVALOR.Net.Command
 {
     /// <summary>
     /// 転送タイプを変更するコマンドを扱うクラスです。

@@ -2,7 +2,7 @@ using System;
 using MELVALOR.IO;
 using MELVALOR.PathString;
 
-namespace MELVALOR.Net.Command.a
+namespace MELVALOR.Net.Command
 {
     /// <summary>
     /// フォルダを作成するコマンドを表すクラスです。
