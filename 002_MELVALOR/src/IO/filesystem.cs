@@ -563,7 +563,7 @@ namespace MELVALOR.IO
 		/// <param name="stream">読み込み元</param>
 		internal void ReadFrom0( global::System.IO.Stream stream ) {
 			DataCommand data = FtpClient.Builder.CreateTransferCommand();
-			Run( FtpClient.Builder.CreateFileInfoCommand( filePath.Parent2 ), new TransferTypeCommand( transferType ), data, new StoreCommand2( data, filePath, stream ) );
+			Run( FtpClient.Builder.CreateFileInfoCommand( filePath.Parent2 ), new TransferTypeCommand( transferType ), data, new StoreCommand( data, filePath, stream ) );
 			Refresh();
 		}
 		/// <summary>

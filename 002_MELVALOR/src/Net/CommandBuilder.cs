@@ -199,12 +199,12 @@ namespace MELVALOR.Net {
 
 			switch(this._ListType) {
 				case ListType.NLSTExtend	:
-					return new StoreCommand(CreateTransferCommand(),this._NLSTCommandOption,true,path,this._ListCache,this._DebugLog);
+					return new NameListCommand(CreateTransferCommand(),this._NLSTCommandOption,true,path,this._ListCache,this._DebugLog);
 				case ListType.NLST			:
-					return new StoreCommand(CreateTransferCommand(),this._NLSTCommandOption,false,path,this._ListCache,this._DebugLog);
+					return new NameListCommand(CreateTransferCommand(),this._NLSTCommandOption,false,path,this._ListCache,this._DebugLog);
 				case ListType.LIST			:
 				default						:
-					return new RetrieveCommand2(CreateTransferCommand(),path,this._ListCache,this._DebugLog);
+					return new ListCommand(CreateTransferCommand(),path,this._ListCache,this._DebugLog);
 			}
 		}
 
@@ -214,10 +214,10 @@ namespace MELVALOR.Net {
 			switch(this._ListType) {
 				case ListType.NLST			:
 				case ListType.NLSTExtend	:
-					return new StoreCommand(CreateTransferCommand(),this._NLSTCommandOption,false,path,this._ListCache,this._DebugLog);
+					return new NameListCommand(CreateTransferCommand(),this._NLSTCommandOption,false,path,this._ListCache,this._DebugLog);
 				case ListType.LIST			:
 				default						:
-					return new RetrieveCommand2(CreateTransferCommand(),path,this._ListCache,this._DebugLog);
+					return new ListCommand(CreateTransferCommand(),path,this._ListCache,this._DebugLog);
 			}
 		}
 

@@ -1,26 +1,39 @@
+using MELVALOR.IO;
 using MELVALOR.PathString;
+using System.IO;
 
 namespace MELVALOR.Net.Command
 {
-	/// <summary>
-	/// データを送信し、その結果をキャッシュへ読み込みます。
-	/// </summary>
-	internal partial class StoreCommand : FileCommand
-	{
-		private readonly UploadBuffer m_upload;
+    /// <summary>
+    /// ファイルをアップロードするコマンドを表すクラスです。
+    /// </summary>
+    internal partial class StoreCommand : FtpCommand
+    {
+        /// <summary>
+        /// アップロードするファイルを表すPathStringクラスのインスタンスです。
+        /// </summary>
+        private FilePath file;
 
-		public StoreCommand(DataCommand dataCommand, string command, bool addSuffix, IPath path, DirectoryCache cache, DebugLogger logger) : base(path, cache, logger) {
-			if (addSuffix) {
-				m_upload = new UploadBuffer(dataCommand, command + "R", path);
-			} else {
-				m_upload = new UploadBuffer(dataCommand, command, path);
-			}
-			AddCommand(dataCommand);
-			AddCommand(m_upload);
-		}
+        /// <summary>
+        /// データコネクションを用意したコマンドのインスタンスです。
+        /// </summary>
+        private DataCommand dataCommand;
 
-		protected override string GetTransferTarget() {
-			return m_upload.Text;
-		}
-	}
+        /// <summary>
+        /// アップロードするデータを格納したストリームです。
+        /// </summary>
+        private Stream stream;
+
+        public StoreCommand(DataCommand command, FilePath path, Stream input)
+        {
+            dataCommand = command;
+            file = path;
+            stream = input;
+        }
+
+        protected override bool ExecuteCore()
+        {
+            return TransferData("STOR" + PathArgument(file), dataCommand, stream, true);
+        }
+    }
 }

@@ -4,9 +4,9 @@ using MELVALOR.PathString;
 namespace MELVALOR.Net.Command
 {
 	/// <summary>
-	/// アップロードするデータを保持します。
+	/// NLSTコマンドで受信したリストを保持します。
 	/// </summary>
-	internal partial class UploadBuffer : FtpCommand
+	internal partial class NameListDownload : FtpCommand
 	{
 		private readonly DataCommand m_dataCommand;
 		private readonly MemoryStream m_buffer;
@@ -22,7 +22,7 @@ namespace MELVALOR.Net.Command
 		/// <summary>
 		/// データコマンド、送信するコマンド、対象のパスを指定して生成します。
 		/// </summary>
-		public UploadBuffer(DataCommand dataCommand, string command, IPath path) {
+		public NameListDownload(DataCommand dataCommand, string command, IPath path) {
 			m_dataCommand = dataCommand;
 			m_buffer = new MemoryStream();
 			m_path = path;

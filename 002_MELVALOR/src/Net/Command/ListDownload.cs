@@ -4,9 +4,9 @@ using MELVALOR.PathString;
 namespace MELVALOR.Net.Command
 {
 	/// <summary>
-	/// ダウンロードしたデータを保持します。
+	/// LISTコマンドで受信したリストを保持します。
 	/// </summary>
-	internal partial class DownloadStream : FtpCommand
+	internal partial class ListDownload : FtpCommand
 	{
 		private readonly DataCommand m_dataCommand;
 		private readonly MemoryStream m_stream;
@@ -23,7 +23,7 @@ namespace MELVALOR.Net.Command
 		/// </summary>
 		/// <param name="dataCommand">データコネクションを扱うコマンド</param>
 		/// <param name="path">ダウンロードするパス</param>
-		public DownloadStream(DataCommand dataCommand, IPath path) {
+		public ListDownload(DataCommand dataCommand, IPath path) {
 			m_dataCommand = dataCommand;
 			m_stream = new MemoryStream();
 			m_path = path;
