@@ -150,7 +150,7 @@ namespace MELVALOR.IO
 	/// <summary>
 	/// FTPディレクトリへのアクセスを提供します。
 	/// </summary>
-	public sealed partial class DirectoryInfo : FileSystemInfo
+	public sealed class DirectoryInfo : FileSystemInfo
 	{
 
 		/// <summary>
@@ -400,7 +400,7 @@ namespace MELVALOR.IO
 	/// <summary>
 	/// FTPファイルへのアクセスを提供します。このクラスは継承できません。
 	/// </summary>
-	public sealed partial class FileInfo : FileSystemInfo
+	public sealed class FileInfo : FileSystemInfo
 	{
 		/// <summary>
 		/// 転送タイプ

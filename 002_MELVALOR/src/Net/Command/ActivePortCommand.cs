@@ -6,7 +6,7 @@ namespace MELVALOR.Net.Command
     /// <summary>
     /// PORT実行のコマンドを表すクラスです。
     /// </summary>
-    internal partial class ActivePortCommand : DataCommand
+    internal class ActivePortCommand : DataCommand
     {
         private PortEntry portEntry;
 

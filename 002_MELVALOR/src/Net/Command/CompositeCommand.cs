@@ -5,7 +5,7 @@ namespace MELVALOR.Net.Command
 	/// <summary>
 	/// 複数のコマンドをまとめて実行するコマンドです。
 	/// </summary>
-	internal partial class CompositeCommand : FtpCommand
+	internal class CompositeCommand : FtpCommand
 	{
 		/// <summary>
 		/// 実行するコマンドのリストです。

@@ -5,7 +5,7 @@ namespace MELVALOR.Net.Command
 	/// <summary>
 	/// キャッシュを使ってファイルの情報を取得するコマンドの基底クラスです。
 	/// </summary>
-	internal abstract partial class FileCommand : CompositeCommand
+	internal abstract class FileCommand : CompositeCommand
 	{
 		/// <summary>
 		/// 取得したファイル名を返します。

@@ -7,7 +7,7 @@ namespace MELVALOR.Net.Command
 	/// <summary>
 	/// HELPコマンドで、サーバーがサポートしているコマンドのリストを取得します。
 	/// </summary>
-	internal partial class HelpCommand : FtpCommand
+	internal class HelpCommand : FtpCommand
 	{
 		/// <summary>
 		/// 取得したコマンドのリストを返します。

@@ -5,7 +5,7 @@ namespace MELVALOR.Net.Command
 	/// <summary>
 	/// LISTコマンドでリストを受信し、その結果をキャッシュへ読み込みます。
 	/// </summary>
-	internal partial class ListCommand : FileCommand
+	internal class ListCommand : FileCommand
 	{
 		private readonly ListDownload m_list;
 

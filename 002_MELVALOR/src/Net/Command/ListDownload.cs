@@ -6,7 +6,7 @@ namespace MELVALOR.Net.Command
 	/// <summary>
 	/// LISTコマンドで受信したリストを保持します。
 	/// </summary>
-	internal partial class ListDownload : FtpCommand
+	internal class ListDownload : FtpCommand
 	{
 		private readonly DataCommand m_dataCommand;
 		private readonly MemoryStream m_stream;

@@ -5,7 +5,7 @@ namespace MELVALOR.Net.Command
 	/// <summary>
 	/// NLSTコマンドでリストを受信し、その結果をキャッシュへ読み込みます。
 	/// </summary>
-	internal partial class NameListCommand : FileCommand
+	internal class NameListCommand : FileCommand
 	{
 		private readonly NameListDownload m_nameList;
 

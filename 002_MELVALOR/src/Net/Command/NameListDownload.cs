@@ -6,7 +6,7 @@ namespace MELVALOR.Net.Command
 	/// <summary>
 	/// NLSTコマンドで受信したリストを保持します。
 	/// </summary>
-	internal partial class NameListDownload : FtpCommand
+	internal class NameListDownload : FtpCommand
 	{
 		private readonly DataCommand m_dataCommand;
 		private readonly MemoryStream m_buffer;

@@ -3,7 +3,7 @@ namespace MELVALOR.Net.Command
 	/// <summary>
 	/// サーバーからのレスポンスのみを受け取ります。
 	/// </summary>
-	internal partial class ResponseCommand : FtpCommand
+	internal class ResponseCommand : FtpCommand
 	{
 		/// <summary>
 		/// 受け取ったメッセージを返します。

@@ -6,7 +6,7 @@ namespace MELVALOR.Net.Command
     /// <summary>
     /// ファイルをダウンロードするコマンドを表すクラスです。
     /// </summary>
-    internal partial class RetrieveCommand : FtpCommand
+    internal class RetrieveCommand : FtpCommand
     {
         /// <summary>
         /// ダウンロードするファイルを表すPathStringクラスのインスタンスです。

@@ -7,7 +7,7 @@ namespace MELVALOR.Net.Command
     /// <summary>
     /// ファイルをアップロードするコマンドを表すクラスです。
     /// </summary>
-    internal partial class StoreCommand : FtpCommand
+    internal class StoreCommand : FtpCommand
     {
         /// <summary>
         /// アップロードするファイルを表すPathStringクラスのインスタンスです。

@@ -6,7 +6,7 @@ namespace MELVALOR.Net.DataConnection
 	/// <summary>
 	/// データコネクションをアクティブモードで行います。
 	/// </summary>
-    partial class ActiveDataConnection : DataTransfer
+    class ActiveDataConnection : DataTransfer
 	{
 		/// <summary>
 		/// 待ち受けを行うEndPoint。
