@@ -174,7 +174,7 @@ namespace MELVALOR.IO
 		/// <summary>
 		/// パス・指定した文字列を除くを取得します。
 		/// </summary>
-		public override string Name { get { return directoryPath.Name3; } }
+		public override string Name { get { return directoryPath.Name; } }
 		/// <summary>
 		/// 親ディレクトリを表す<see cref="DirectoryInfo"/>を取得します。
 		/// </summary>
@@ -182,7 +182,7 @@ namespace MELVALOR.IO
             get {
 				if ( directoryPath.IsRoot )
 					return this;
-				return new DirectoryInfo( FtpClient, directoryPath.Parent3.Path3 );
+				return new DirectoryInfo( FtpClient, directoryPath.Parent.Path );
             }
         }
 		/// <summary>
@@ -300,8 +300,8 @@ namespace MELVALOR.IO
                 existsCache.SetExists( true );
 				return;
 			}
-            FtpCommand Command = FtpClient.Builder.CreateFileInfoCommand( directoryPath.Parent3 );
-            FileCommand RefreshCommand = FtpClient.Builder.CreateListCommand( directoryPath.Parent3 );
+            FtpCommand Command = FtpClient.Builder.CreateFileInfoCommand( directoryPath.Parent );
+            FileCommand RefreshCommand = FtpClient.Builder.CreateListCommand( directoryPath.Parent );
 
             CompositeCommand compositeCommand = new CompositeCommand( new FtpCommand[ 2 ] { Command, RefreshCommand } );
 
@@ -321,7 +321,7 @@ namespace MELVALOR.IO
 		/// <param name="path">ディレクトリ名</param>
 		/// <returns>生成された <see cref="DirectoryInfo"/> </returns>
 		public DirectoryInfo CreateSubdirectory( string path ) {
-			string FilePath = Path.Combine( this.directoryPath.Path3, path );
+			string FilePath = Path.Combine( this.directoryPath.Path, path );
 			DirectoryInfo Info = new DirectoryInfo( FtpClient, FilePath );
 			if (Info.Exists)
 				throw new IOException("ディレクトリはすでに存在します。");
@@ -361,7 +361,7 @@ namespace MELVALOR.IO
 		/// ディレクトリを作成します。
 		/// </summary>
 		private void Create() {
-			Run( FtpClient.Builder.CreateFileInfoCommand( directoryPath.Parent3 ), new MakeDirectory( directoryPath ) );
+			Run( FtpClient.Builder.CreateFileInfoCommand( directoryPath.Parent ), new MakeDirectory( directoryPath ) );
 			existsCache.SetExists( true );
 		}
 		/// <summary>
@@ -375,7 +375,7 @@ namespace MELVALOR.IO
 		/// 空のディレクトリを削除します。
 		/// </summary>
 		public void Delete() {
-			Run( FtpClient.Builder.CreateFileInfoCommand( directoryPath.Parent3 ), new RemoveDirectory( directoryPath ) );
+			Run( FtpClient.Builder.CreateFileInfoCommand( directoryPath.Parent ), new RemoveDirectory( directoryPath ) );
 			Refresh();
 		}
 		/// <summary>
@@ -384,7 +384,7 @@ namespace MELVALOR.IO
 		/// <param name="destDirName">移動先のパス</param>
 		public void MoveTo( string destDirName ) {
 			DirectoryPath destination = new DirectoryPath( destDirName );
-			Run( FtpClient.Builder.CreateFileInfoCommand( directoryPath.Parent3 ), new RenameCommand( directoryPath, destination ) );
+			Run( FtpClient.Builder.CreateFileInfoCommand( directoryPath.Parent ), new RenameCommand( directoryPath, destination ) );
 			Refresh();
 			directoryPath = destination;
 		}
@@ -440,7 +440,7 @@ namespace MELVALOR.IO
 		/// </summary>
 		/// <returns>親ディレクトリのパス。</returns>
 		public string DirectoryName {
-			get { return filePath.Parent2.Path3; }
+			get { return filePath.Parent.Path; }
 		}
 		/// <summary>
 		/// 親ディレクトリのインスタンスを取得します。
@@ -454,7 +454,7 @@ namespace MELVALOR.IO
 		/// </summary>
 		/// <returns>ファイル名。</returns>
 		public override string Name {
-			get { return filePath.Name2; }
+			get { return filePath.Name; }
 		}
 		/// <summary>
 		/// Ftpファイルの作成日時を取得します。
@@ -538,7 +538,7 @@ namespace MELVALOR.IO
 		/// </summary>
 		private void Exists0() {
 			FileCommand list = FtpClient.Builder.CreateNameListCommand( filePath );
-			CompositeCommand command = new CompositeCommand( FtpClient.Builder.CreateFileInfoCommand( filePath.Parent2 ), list );
+			CompositeCommand command = new CompositeCommand( FtpClient.Builder.CreateFileInfoCommand( filePath.Parent ), list );
 			FtpClient.Execute( command );
 			if ( !command.HasFailed )
 				foreach ( ListData data in FtpClient.ListDataLoader.GetDatas( list.FileName ) )
@@ -555,7 +555,7 @@ namespace MELVALOR.IO
 		/// <param name="stream">書き込み先</param>
 		internal void WriteTo0( global::System.IO.Stream stream ) {
 			DataCommand data = FtpClient.Builder.CreateTransferCommand();
-			Run( FtpClient.Builder.CreateFileInfoCommand( filePath.Parent2 ), new TransferTypeCommand( transferType ), data, new RetrieveCommand( data, filePath, stream ) );
+			Run( FtpClient.Builder.CreateFileInfoCommand( filePath.Parent ), new TransferTypeCommand( transferType ), data, new RetrieveCommand( data, filePath, stream ) );
 		}
 		/// <summary>
 		/// 指定したStreamの内容をファイルとしてアップロードする
@@ -563,7 +563,7 @@ namespace MELVALOR.IO
 		/// <param name="stream">読み込み元</param>
 		internal void ReadFrom0( global::System.IO.Stream stream ) {
 			DataCommand data = FtpClient.Builder.CreateTransferCommand();
-			Run( FtpClient.Builder.CreateFileInfoCommand( filePath.Parent2 ), new TransferTypeCommand( transferType ), data, new StoreCommand( data, filePath, stream ) );
+			Run( FtpClient.Builder.CreateFileInfoCommand( filePath.Parent ), new TransferTypeCommand( transferType ), data, new StoreCommand( data, filePath, stream ) );
 			Refresh();
 		}
 		/// <summary>
@@ -577,7 +577,7 @@ namespace MELVALOR.IO
 		/// ファイルを削除します。
 		/// </summary>
 		public void Delete() {
-			Run( FtpClient.Builder.CreateFileInfoCommand( filePath.Parent2 ), new DeleteFile( filePath ) );
+			Run( FtpClient.Builder.CreateFileInfoCommand( filePath.Parent ), new DeleteFile( filePath ) );
 			Refresh();
 		}
 		/// <summary>
@@ -586,7 +586,7 @@ namespace MELVALOR.IO
 		/// <param name="destFileName">移動先のパス</param>
 		public void MoveTo( string destFileName ) {
 			FilePath destination = new FilePath( destFileName );
-			Run( FtpClient.Builder.CreateFileInfoCommand( filePath.Parent2 ), new RenameCommand( filePath, destination ) );
+			Run( FtpClient.Builder.CreateFileInfoCommand( filePath.Parent ), new RenameCommand( filePath, destination ) );
 			Refresh();
 			filePath = destination;
 		}

@@ -22,7 +22,7 @@ namespace MELVALOR.PathString
         /// <summary>
         /// パス文字列を返します。
         /// </summary>
-        public string Path3 { get { return PathName; } }
+        public string Path { get { return PathName; } }
 
         /// <summary>
         /// 最後の\を除いたパス文字列を返します。
@@ -47,7 +47,7 @@ namespace MELVALOR.PathString
         /// <summary>
         /// このオブジェクトが参照するパスの、上位るディレクトリを指すオブジェクトを返します。
         /// </summary>
-        public DirectoryPath Parent3
+        public DirectoryPath Parent
         {
             get
             {
@@ -57,7 +57,7 @@ namespace MELVALOR.PathString
                 }
                 //一番下の文字が\なのでそれを省いて検索
                 string path = TrimmedPath;
-                path = path.Substring(0, path.LastIndexOf(Path.DirectorySeparatorChar));
+                path = path.Substring(0, path.LastIndexOf(IO.Path.DirectorySeparatorChar));
                 return new DirectoryPath(path);
             }
         }
@@ -65,7 +65,7 @@ namespace MELVALOR.PathString
         /// <summary>
         /// このオブジェクトが参照するパスの、ディレクトリ名を返します。
         /// </summary>
-        public string Name3
+        public string Name
         {
             get
             {
@@ -76,17 +76,11 @@ namespace MELVALOR.PathString
                 else
                 {
                     string name = PathName.Substring(0, PathName.Length - 1);
-                    name = name.Substring(name.LastIndexOf(Path.DirectorySeparatorChar) + 1);
+                    name = name.Substring(name.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1);
                     return name;
                 }
             }
         }
-
-        string IPath.Path { get { return Path3; } }
-
-        DirectoryPath IPath.Parent { get { return Parent3; } }
-
-        string IPath.Name { get { return Name3; } }
         #endregion
 
         #region コンストラクタ
@@ -95,7 +89,7 @@ namespace MELVALOR.PathString
         /// </summary>
         public DirectoryPath()
         {
-            PathName = Path.DirectorySeparatorChar + "";
+            PathName = IO.Path.DirectorySeparatorChar + "";
             PathIsRoot = true;
         }
 
@@ -109,7 +103,7 @@ namespace MELVALOR.PathString
         public DirectoryPath(string pathString)
         {
             string buffer = pathString;
-            string slash = Path.DirectorySeparatorChar + "";
+            string slash = IO.Path.DirectorySeparatorChar + "";
             string doubleSlash = slash + slash;
             // 同じスラッシュが二つ連続しているとGetFilesでArgumentExceptionになる。
             while (buffer.IndexOf(doubleSlash) != -1)
@@ -117,24 +111,24 @@ namespace MELVALOR.PathString
                 buffer = buffer.Replace(doubleSlash, slash);
             }
             // ルートパスであるか。
-            if (buffer.Equals(Path.DirectorySeparatorChar.ToString()))
+            if (buffer.Equals(IO.Path.DirectorySeparatorChar.ToString()))
             {
                 PathIsRoot = true;
                 PathName = buffer;
                 return;
             }
             // 最後にスラッシュが足りない場合に付け加える。
-            if (!buffer.EndsWith(Path.DirectorySeparatorChar.ToString()))
+            if (!buffer.EndsWith(IO.Path.DirectorySeparatorChar.ToString()))
             {
-                buffer += Path.DirectorySeparatorChar;
+                buffer += IO.Path.DirectorySeparatorChar;
             }
             // パスの始まりに必要な文字が足りない場合に追加する。
-            if (!buffer.StartsWith(Path.DirectorySeparatorChar.ToString()))
+            if (!buffer.StartsWith(IO.Path.DirectorySeparatorChar.ToString()))
             {
-                buffer = Path.DirectorySeparatorChar + buffer;
+                buffer = IO.Path.DirectorySeparatorChar + buffer;
             }
             PathName = buffer;
-            PathIsRoot = PathName.Equals(Path.DirectorySeparatorChar.ToString());
+            PathIsRoot = PathName.Equals(IO.Path.DirectorySeparatorChar.ToString());
         }
 
         /// <summary>
@@ -143,7 +137,7 @@ namespace MELVALOR.PathString
         /// <param name="directory">相対パスの元になるディレクトリのパスのオブジェクト</param>
         /// <param name="otherPath">相対パスのパスの文字列</param>
         public DirectoryPath(DirectoryPath directory, string otherPath)
-            : this(directory.Path3 + otherPath)
+            : this(directory.Path + otherPath)
         {
 
         }
@@ -163,7 +157,7 @@ namespace MELVALOR.PathString
             }
             else
             {
-                return new DirectoryPath(Parent3, otherPath);
+                return new DirectoryPath(Parent, otherPath);
             }
         }
 
@@ -185,13 +179,13 @@ namespace MELVALOR.PathString
         {
             System.Collections.ArrayList parents = new System.Collections.ArrayList();
             DirectoryPath tmpPath = this;
-            while (!otherPath.Path3.StartsWith(tmpPath.Path3))
+            while (!otherPath.Path.StartsWith(tmpPath.Path))
             {
                 parents.Add("..");
-                tmpPath = tmpPath.Parent3;
+                tmpPath = tmpPath.Parent;
             }
-            string children = otherPath.Path3.Substring(tmpPath.Path3.Length);
-            foreach (string slush in children.Split(Path.DirectorySeparatorChar))
+            string children = otherPath.Path.Substring(tmpPath.Path.Length);
+            foreach (string slush in children.Split(IO.Path.DirectorySeparatorChar))
             {
                 if (slush.Length != 0)
                 {

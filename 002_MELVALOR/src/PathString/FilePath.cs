@@ -18,17 +18,17 @@ namespace MELVALOR.PathString
         /// <summary>
         /// パス文字列を返します。
         /// </summary>
-        public string Path2 { get { return PathName; } }
+        public string Path { get { return PathName; } }
 
         /// <summary>
         /// このオブジェクトが参照するパスの、上位るディレクトリを指すオブジェクトを返します。
         /// </summary>
-        public DirectoryPath Parent2
+        public DirectoryPath Parent
         {
             get
             {
                 string path = PathName;
-                path = path.Substring(0, path.LastIndexOf(Path.DirectorySeparatorChar));
+                path = path.Substring(0, path.LastIndexOf(IO.Path.DirectorySeparatorChar));
                 return new DirectoryPath(path);
             }
         }
@@ -36,20 +36,14 @@ namespace MELVALOR.PathString
         /// <summary>
         /// このオブジェクトが参照するパスのファイル名を返します。
         /// </summary>
-        public string Name2
+        public string Name
         {
             get
             {
-                string name = PathName.Substring(PathName.LastIndexOf(Path.DirectorySeparatorChar) + 1);
+                string name = PathName.Substring(PathName.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1);
                 return name;
             }
         }
-
-        string IPath.Path { get { return Path2; } }
-
-        DirectoryPath IPath.Parent { get { return Parent2; } }
-
-        string IPath.Name { get { return Name2; } }
         #endregion
 
         #region コンストラクタ
@@ -60,7 +54,7 @@ namespace MELVALOR.PathString
         public FilePath(string pathString)
         {
             string buffer = pathString;
-            string slash = Path.DirectorySeparatorChar + "";
+            string slash = IO.Path.DirectorySeparatorChar + "";
             string doubleSlash = slash + slash;
 
             // 同じスラッシュが二つ連続しているとGetFilesでArgumentExceptionになる。
@@ -69,21 +63,21 @@ namespace MELVALOR.PathString
                 buffer = buffer.Replace(doubleSlash, slash);
             }
             // スラッシュのみのパスの場合。
-            if (buffer.Equals(Path.DirectorySeparatorChar.ToString()))
+            if (buffer.Equals(IO.Path.DirectorySeparatorChar.ToString()))
             {
                 PathName = buffer;
                 return;
             }
             // 最後がスラッシュの場合、ファイルではなくディレクトリのパスの為、除外。
-            if (buffer.EndsWith(Path.DirectorySeparatorChar.ToString()))
+            if (buffer.EndsWith(IO.Path.DirectorySeparatorChar.ToString()))
             {
                 throw new ArgumentException("ファイルのパスではありません", "pathString");
             }
 
             // パスの始まりに必要な文字が足りない場合に追加する。
-            if (!buffer.StartsWith(Path.DirectorySeparatorChar.ToString()))
+            if (!buffer.StartsWith(IO.Path.DirectorySeparatorChar.ToString()))
             {
-                buffer = Path.DirectorySeparatorChar + buffer;
+                buffer = IO.Path.DirectorySeparatorChar + buffer;
             }
 
             PathName = buffer;
@@ -95,7 +89,7 @@ namespace MELVALOR.PathString
         /// <param name="directory">相対パスの元になるディレクトリへのオブジェクト</param>
         /// <param name="otherPath">相対パスのファイルパス文字列</param>
         public FilePath(DirectoryPath directory, string otherPath)
-            : this(directory.Path3 + otherPath)
+            : this(directory.Path + otherPath)
         {
 
         }
@@ -108,7 +102,7 @@ namespace MELVALOR.PathString
         /// <returns>上位ディレクトリから見た相対パスのオブジェクト</returns>
         public IPath GetOtherPath(string otherPath)
         {
-            return new FilePath(Parent2, otherPath);
+            return new FilePath(Parent, otherPath);
         }
         #region Objectの基底クラスの継承元
         public override bool Equals(object obj)

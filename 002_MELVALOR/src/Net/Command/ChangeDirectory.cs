@@ -71,7 +71,7 @@ namespace MELVALOR.Net.Command
                         if (t.Equals(".."))
                         {
                             // カレントディレクトリを変更する
-                            session.CurrentPath = session.CurrentPath.Parent3;
+                            session.CurrentPath = session.CurrentPath.Parent;
                         }
                         else
                         {
@@ -94,7 +94,7 @@ namespace MELVALOR.Net.Command
                 if (session.CurrentPath.Equals(target)) { return true; }
 
                 // 目的のディレクトリへ直接移動する
-                if (ChangeTo(target.Path3))
+                if (ChangeTo(target.Path))
                 {
                     // 移動する場所のフルパスをカレントパスに設定する
                     session.CurrentPath = target;
@@ -138,7 +138,7 @@ namespace MELVALOR.Net.Command
                 case (ReplyCode)550:
                     // 失敗した時
                     result = new FtpErrorException(response, t, "存在しないディレクトリを参照しようとしました。\r\n"
-                                                    + target.Path3);
+                                                    + target.Path);
                     return false;
 
                 case (ReplyCode)10001:

@@ -24,15 +24,15 @@ namespace MELVALOR.Net.Command
             string t;
 
             // コマンドを作成する
-            if (file.Parent2.Equals(session.CurrentPath))
+            if (file.Parent.Equals(session.CurrentPath))
             {
                 // 目的のパスが現在のカレントディレクトリの下の場合は相対パスで削除する
-                t = "DELE " + file.Name2;
+                t = "DELE " + file.Name;
             }
             else
             {
                 // 目的のパスが現在のカレントディレクトリの下にない場合は絶対パスで削除する
-                t = "DELE " + file.Path2;
+                t = "DELE " + file.Path;
             }
 
             // コマンドを送信してファイルを削除する
@@ -50,7 +50,7 @@ namespace MELVALOR.Net.Command
                     // 削除に失敗した時
                     {
                         string msg = "ファイル又は、フォルダの削除に失敗しました。\r\n"
-                                     + "ファイル又は、フォルダ " + file.Path2 + " は存在しないか、アクセスできない状態です。";
+                                     + "ファイル又は、フォルダ " + file.Path + " は存在しないか、アクセスできない状態です。";
                         result = new FtpErrorException(response, t, msg);
                         return false;
                     }

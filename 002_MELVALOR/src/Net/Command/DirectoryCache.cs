@@ -216,7 +216,7 @@ namespace MELVALOR.Net.Command
                 // 目的のパスがルートから始まっていない場合は指定されたフォルダのパスを前に足す
                 if (Key.StartsWith(Path.DirectorySeparatorChar.ToString()) == false)
                 {
-                    Key = directory.Path3 + Key;
+                    Key = directory.Path + Key;
                 }
 
                 // 不必要なカレント参照記号があったら削除して文字列を綺麗にする

@@ -24,15 +24,15 @@ namespace MELVALOR.Net.Command
             string t;
 
             // コマンドを作成する
-            if (directory.Parent3.Equals(session.CurrentPath))
+            if (directory.Parent.Equals(session.CurrentPath))
             {
                 // カレントディレクトリにディレクトリを作成する場合
-                t = "MKD " + directory.Name3;
+                t = "MKD " + directory.Name;
             }
             else
             {
                 // カレントディレクトリ以外にディレクトリを作成する場合
-                t = "MKD " + directory.Path3;
+                t = "MKD " + directory.Path;
             }
 
             //　作成コマンドを送信
@@ -49,13 +49,13 @@ namespace MELVALOR.Net.Command
                 case (ReplyCode)550:
                     // 作成に失敗した時（存在しないディレクトリを参照しようとした時）
                     result = new FtpErrorException(response, t, "存在しないディレクトリを参照しようとしました。\r\n"
-                                                    + directory.Path3);
+                                                    + directory.Path);
                     return false;
 
                 case (ReplyCode)521:
                     // 作成に失敗した時（ファイル/フォルダがすでに存在する場合）
                     result = new FtpErrorException(response, t, "ディレクトリを作成できません。ディレクトリはすでに存在します。\r\n"
-                                                    + directory.Path3);
+                                                    + directory.Path);
                     return false;
 
                 case (ReplyCode)10001:

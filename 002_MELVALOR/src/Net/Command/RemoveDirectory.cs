@@ -23,15 +23,15 @@ namespace MELVALOR.Net.Command
             string t;
 
             // コマンドを作成する
-            if (directory.Parent3.Equals(session.CurrentPath))
+            if (directory.Parent.Equals(session.CurrentPath))
             {
                 // 目的のフォルダがカレントディレクトリに存在する場合
-                t = "RMD " + directory.Name3;
+                t = "RMD " + directory.Name;
             }
             else
             {
                 // カレントディレクトリに目的のフォルダが存在しない場合
-                t = "RMD " + directory.Path3;
+                t = "RMD " + directory.Path;
             }
 
             // コマンドを送信してディレクトリを削除する
@@ -49,7 +49,7 @@ namespace MELVALOR.Net.Command
                     // 削除に失敗した時
                     {
                         string msg = "ファイル又は、フォルダの削除に失敗しました。\r\n"
-                                     + "ファイル又は、フォルダ " + directory.Path3 + " は存在しないか、アクセスできない状態です。";
+                                     + "ファイル又は、フォルダ " + directory.Path + " は存在しないか、アクセスできない状態です。";
                         result = new FtpErrorException(response, t, msg);
                         return false;
                     }
