@@ -523,7 +523,7 @@ namespace MELVALOR.IO
 		private void AccuireExists() {
 			if ( existsCache.IsValid )
 				return;
-			this.Exists0();
+			this.ReadListEntry();
 		}
 		/// <summary>
 		/// メタデータがキャッシュになければデータを取得してキャッシュに格納する
@@ -531,12 +531,12 @@ namespace MELVALOR.IO
 		private void AccuireMetadataStatus() {
 			if ( metadataCache.IsValid )
 				return;
-			this.Exists0();
+			this.ReadListEntry();
 		}
 		/// <summary>
 		/// ファイルのリストを取得して、存在とメタデータをキャッシュに格納する
 		/// </summary>
-		private void Exists0() {
+		private void ReadListEntry() {
 			FileCommand list = FtpClient.Builder.CreateNameListCommand( filePath );
 			CompositeCommand command = new CompositeCommand( FtpClient.Builder.CreateFileInfoCommand( filePath.Parent ), list );
 			FtpClient.Execute( command );
@@ -553,7 +553,7 @@ namespace MELVALOR.IO
 		/// ファイルをダウンロードして指定したStreamへ書き込む
 		/// </summary>
 		/// <param name="stream">書き込み先</param>
-		internal void WriteTo0( global::System.IO.Stream stream ) {
+		internal void Download( global::System.IO.Stream stream ) {
 			DataCommand data = FtpClient.Builder.CreateTransferCommand();
 			Run( FtpClient.Builder.CreateFileInfoCommand( filePath.Parent ), new TransferTypeCommand( transferType ), data, new RetrieveCommand( data, filePath, stream ) );
 		}
@@ -561,7 +561,7 @@ namespace MELVALOR.IO
 		/// 指定したStreamの内容をファイルとしてアップロードする
 		/// </summary>
 		/// <param name="stream">読み込み元</param>
-		internal void ReadFrom0( global::System.IO.Stream stream ) {
+		internal void Upload( global::System.IO.Stream stream ) {
 			DataCommand data = FtpClient.Builder.CreateTransferCommand();
 			Run( FtpClient.Builder.CreateFileInfoCommand( filePath.Parent ), new TransferTypeCommand( transferType ), data, new StoreCommand( data, filePath, stream ) );
 			Refresh();
@@ -602,7 +602,7 @@ namespace MELVALOR.IO
 				throw new IOException();
 			using ( System.IO.FileStream ExternalStream = Info.Open( global::System.IO.FileMode.Create, global::System.IO.FileAccess.Write ) ) {
 				try {
-					this.WriteTo0( ExternalStream );
+					this.Download( ExternalStream );
 				}
 			    catch ( FtpErrorException Ex ) {
 			        ExternalStream.Close();
@@ -626,7 +626,7 @@ namespace MELVALOR.IO
 		/// <returns>読み取り専用の <see cref="FileStream" />。</returns>
 		public FileStream OpenRead() {
 			MemoryStream stream = new MemoryStream();
-			this.WriteTo0( stream );
+			this.Download( stream );
 
 			return new FileStream( stream );
 		}
@@ -644,7 +644,7 @@ namespace MELVALOR.IO
 		public void WriteTo( global::System.IO.Stream WriteStream ) {
 			if ( !WriteStream.CanWrite )
 				throw new NotSupportedException();
-			WriteTo0( WriteStream );
+			Download( WriteStream );
 		}
 		/// <summary>
 		/// 指定したpathへ書き込む
@@ -662,7 +662,7 @@ namespace MELVALOR.IO
 		public void ReadFrom( global::System.IO.Stream ReadStream ) {
 			if ( !ReadStream.CanRead )
 				throw new NotSupportedException();
-			ReadFrom0( ReadStream );
+			Upload( ReadStream );
 		}
 		/// <summary>
 		/// 指定したpathから読み込む
@@ -805,7 +805,7 @@ namespace MELVALOR.IO
 				innerStream.WriteTo( TargetStream );
 				TargetStream.Position = 0;
 				this.canWrite = false;
-				innerFile.ReadFrom0( TargetStream );
+				innerFile.Upload( TargetStream );
 			}
 			innerStream.Close();
 		}

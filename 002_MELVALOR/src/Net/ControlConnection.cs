@@ -47,7 +47,7 @@ namespace MELVALOR.Net {
 
 			//同期オブジェクト
 			_PipelineSyncObj	= new Object();
-			_DebugLogSyncObj	= new Object();
+			_CompletionSyncObj	= new Object();
 
 			_DebugLog			= debuglog;
 
@@ -95,7 +95,7 @@ namespace MELVALOR.Net {
 
 		//同期オブジェクト
 		private readonly Object _PipelineSyncObj;
-		private readonly Object _DebugLogSyncObj;
+		private readonly Object _CompletionSyncObj;
 
 
 		//内部デフォルト文字エンコード定義
@@ -166,16 +166,16 @@ namespace MELVALOR.Net {
 			Monitor.Exit(_PipelineSyncObj);
 
 			//メッセージスレッドがコマンドを完了するまで待機
-			lock(_DebugLogSyncObj) {
+			lock(_CompletionSyncObj) {
 				while(!command.IsComplete)
-					Monitor.Wait(_DebugLogSyncObj);
+					Monitor.Wait(_CompletionSyncObj);
 			}
 		}
 
 		//メッセージスレッド
 		private void MessageThread() {
 
-			FtpCommand commandpointer;
+			FtpCommand command;
 
 			do {
 
@@ -195,52 +195,50 @@ namespace MELVALOR.Net {
 				Monitor.Exit(_PipelineSyncObj);
 				
 				//最初にたまってるコマンドを取り出します
-				commandpointer = _Pipeline.Dequeue();
+				command = _Pipeline.Dequeue();
 	
 				//サイドイベントへ登録
-				commandpointer.MessageSent += new MessageSendHandler(OnCommandMessageSent);
-				commandpointer.MessageReceived	+= new MessageReceiveHandler(OnCommandMessageReceived);
+				command.MessageSent += new MessageSendHandler(OnCommandMessageSent);
+				command.MessageReceived	+= new MessageReceiveHandler(OnCommandMessageReceived);
 
-				commandpointer.Execute(_Socket,this._Timeout,this._DefaultCommandEncoding,this._FtpEnvironment);
+				command.Execute(_Socket,this._Timeout,this._DefaultCommandEncoding,this._FtpEnvironment);
 
-				commandpointer.MessageSent -= new MessageSendHandler(OnCommandMessageSent);
-				commandpointer.MessageReceived -= new MessageReceiveHandler(OnCommandMessageReceived);
+				command.MessageSent -= new MessageSendHandler(OnCommandMessageSent);
+				command.MessageReceived -= new MessageReceiveHandler(OnCommandMessageReceived);
 
 				//同期オブジェクトイベント発火
-				Monitor.Enter(_DebugLogSyncObj);
-				Monitor.PulseAll(_DebugLogSyncObj);
-				Monitor.Exit(_DebugLogSyncObj);
+				Monitor.Enter(_CompletionSyncObj);
+				Monitor.PulseAll(_CompletionSyncObj);
+				Monitor.Exit(_CompletionSyncObj);
 
 
-			} while(commandpointer.ClosesConnection == false);
+			} while(command.ClosesConnection == false);
 		}
 
 		//FTPサーバへの送信系割り込みハンドラ
 		private void OnCommandMessageSent(object command , MessageArgs e) {
 
-			FtpCommand tmp = (FtpCommand)command;
 			_MessageLog.Append(e);
 			_DebugLog.LogSendMessage(e.Message);
 			OnMessageSent(e);
 
 			//待機中のスレッドを再開させる
-			Monitor.Enter(_DebugLogSyncObj);
-			Monitor.PulseAll(_DebugLogSyncObj);
-			Monitor.Exit(_DebugLogSyncObj);
+			Monitor.Enter(_CompletionSyncObj);
+			Monitor.PulseAll(_CompletionSyncObj);
+			Monitor.Exit(_CompletionSyncObj);
 		}
 
 		//FTPサーバからの受信系割り込みハンドラ
 		private void OnCommandMessageReceived(object command , MessageArgs e) {
 
-			FtpCommand tmp = (FtpCommand)command;
 			_MessageLog.Append(e);
 			_DebugLog.LogReceiveMessage(e.Message);
 			OnMessageReceived(e);
 
 			//待機中のスレッドを再開させる
-			Monitor.Enter(_DebugLogSyncObj);
-			Monitor.PulseAll(_DebugLogSyncObj);
-			Monitor.Exit(_DebugLogSyncObj);
+			Monitor.Enter(_CompletionSyncObj);
+			Monitor.PulseAll(_CompletionSyncObj);
+			Monitor.Exit(_CompletionSyncObj);
 		}
 
 	}

@@ -85,16 +85,16 @@ namespace MELVALOR.Net {
 
 		//==============================================
 		//デバッグ用ログ
-		private readonly MessageLog _DebugLog;
+		private readonly MessageLog _MessageLog;
 		public MessageLog MessageLog {
-			get {return _DebugLog;}
+			get {return _MessageLog;}
 		}
 
 		//==============================================
 		//送受信クラス
-		private readonly CommandBuilder _ClientInfo;
+		private readonly CommandBuilder _Builder;
 		internal CommandBuilder Builder {
-			get {return _ClientInfo;}
+			get {return _Builder;}
 		}
 
 		//==============================================
@@ -210,7 +210,7 @@ namespace MELVALOR.Net {
 
 		//==============================================
 		//デバッグログ
-		private DebugLogger _DebugLog2;
+		private DebugLogger _DebugLog;
 
 		/// <summary>
 		/// ログファイル名を取得または設定する。
@@ -219,10 +219,10 @@ namespace MELVALOR.Net {
 		/// nullを設定するとログを記録しない。
 		/// </remarks>
 		public string DebugLogFileName {
-			get {return _DebugLog2.LogFileName;}
+			get {return _DebugLog.LogFileName;}
 			set {
-				_DebugLog2.LogFileName = value;
-				_DebugLog2.LogInfo("FileNameCharset  -> " + this.FileNameCharset);
+				_DebugLog.LogFileName = value;
+				_DebugLog.LogInfo("FileNameCharset  -> " + this.FileNameCharset);
 			}
 		}
 
@@ -244,8 +244,8 @@ namespace MELVALOR.Net {
 		/// データコネクションのプロトコルモードを取得または設定する
 		/// </summary>
 		public ConnectionModes ConnectionMode {
-			get {return this._ClientInfo.ConnectionMode;}
-			set {this._ClientInfo.ConnectionMode = value;}
+			get {return this._Builder.ConnectionMode;}
+			set {this._Builder.ConnectionMode = value;}
 		}
 
 		//==============================================
@@ -255,8 +255,8 @@ namespace MELVALOR.Net {
 		/// 送受信に使用するリスト引数の形式を取得または設定する
 		/// </summary>
 		public ListType ListType {
-			get {return this._ClientInfo.ListFormat;}
-			set {this._ClientInfo.ListFormat = value;}
+			get {return this._Builder.ListFormat;}
+			set {this._Builder.ListFormat = value;}
 		}
 
 		//==============================================
@@ -266,8 +266,8 @@ namespace MELVALOR.Net {
 		/// ファイルのリストキャッシュの有効期限を取得または設定する
 		/// </summary>
 		public int ListCacheValidityInterval {
-			get {return this._ClientInfo.ListCache.Lifetime;}
-			set {this._ClientInfo.ListCache.Lifetime = value;}
+			get {return this._Builder.ListCache.Lifetime;}
+			set {this._Builder.ListCache.Lifetime = value;}
 		}
 
 
@@ -278,8 +278,8 @@ namespace MELVALOR.Net {
 		/// ファイルリスト取得用の引数を取得または設定する
 		/// </summary>
 		public string NLSTCommandOption {
-			get {return this._ClientInfo.NlstOption;}
-			set {this._ClientInfo.NlstOption = value;}
+			get {return this._Builder.NlstOption;}
+			set {this._Builder.NlstOption = value;}
 		}
 
 
@@ -290,8 +290,8 @@ namespace MELVALOR.Net {
 		/// データ送信量を取得または設定する
 		/// </summary>
 		public long SendDataLength {
-			get {return this._ClientInfo.SendDataLength;}
-			set {this._ClientInfo.SendDataLength = value;}
+			get {return this._Builder.SendDataLength;}
+			set {this._Builder.SendDataLength = value;}
 		}
 
 		//==============================================
@@ -301,8 +301,8 @@ namespace MELVALOR.Net {
 		/// データ受信量を取得または設定する
 		/// </summary>
 		public long ReceiveDataLength {
-			get {return this._ClientInfo.ReceiveDataLength;}
-			set {this._ClientInfo.ReceiveDataLength = value;}
+			get {return this._Builder.ReceiveDataLength;}
+			set {this._Builder.ReceiveDataLength = value;}
 		}
 
 		//==============================================
@@ -312,8 +312,8 @@ namespace MELVALOR.Net {
 		/// ファイルデータ送信のバッファサイズを取得または設定する
 		/// </summary>
 		public int SendBufferSize {
-			get {return this._ClientInfo.SendBufferSize;}
-			set {this._ClientInfo.SendBufferSize = value;}
+			get {return this._Builder.SendBufferSize;}
+			set {this._Builder.SendBufferSize = value;}
 		}
 
 
@@ -324,8 +324,8 @@ namespace MELVALOR.Net {
 		/// ファイルデータ受信のバッファサイズを取得または設定する
 		/// </summary>
 		public int ReceiveBufferSize {
-			get {return this._ClientInfo.ReceiveBufferSize;}
-			set {this._ClientInfo.ReceiveBufferSize = value;}
+			get {return this._Builder.ReceiveBufferSize;}
+			set {this._Builder.ReceiveBufferSize = value;}
 		}
 
 
@@ -368,7 +368,7 @@ namespace MELVALOR.Net {
 			_Connected = false;
 
 			//メッセージログ
-			_DebugLog = new MessageLog();
+			_MessageLog = new MessageLog();
 
 			//リストデータローダー
 			_ListDataLoader = new UnixListDataLoader();
@@ -393,10 +393,10 @@ namespace MELVALOR.Net {
 			_Lock			= new object();
 
 			//送受信した内容をログに吐くオブジェクト初期化
-			_DebugLog2		= new DebugLogger();
+			_DebugLog		= new DebugLogger();
 
 			//送受信オブジェクト
-			_ClientInfo		= new CommandBuilder(LocalPortEntry,_DebugLog2,_FtpEnvironment);
+			_Builder		= new CommandBuilder(LocalPortEntry,_DebugLog,_FtpEnvironment);
 
 			//有効なFTPサーバコマンドを定義
 			_CommandList 	= new CommandList(this);
@@ -427,7 +427,7 @@ namespace MELVALOR.Net {
 				OnConnectionOpening(System.EventArgs.Empty);
 
 				//送受信初期化
-				this._ConnectionHandler								= new ControlConnection(this._ServerAddress,this._DebugLog,this._DebugLog2,this._FtpEnvironment);
+				this._ConnectionHandler								= new ControlConnection(this._ServerAddress,this._MessageLog,this._DebugLog,this._FtpEnvironment);
 				this._ConnectionHandler.TimeOutInterval				= this._TimeOut;
 				this._ConnectionHandler.KeepAliveInterval			= this._KeepAliveInterval;
 				this._ConnectionHandler.TextEncoding				= this._DefaultCommandEncoding;
@@ -438,7 +438,7 @@ namespace MELVALOR.Net {
 				this._ConnectionHandler.KeepAlive		+= new EventHandler(OnConnectionKeepAlive);
 
 				//送受信クラスのマスタコネクションに対FTPサーバ通信クラスのインスタンスを代入
-				this._ClientInfo.ControlConnection = this._ConnectionHandler;
+				this._Builder.ControlConnection = this._ConnectionHandler;
 
 
 				string response = this._ConnectionHandler.Open();
@@ -525,7 +525,7 @@ namespace MELVALOR.Net {
 		/// <param name="baseclient">ディレクトリリストキャッシュ共有を同期する基盤クライアント</param>
 		public void ListCacheSharing(FtpClient baseclient) {
 			//キャッシュ共有
-			this._ClientInfo.ListCache = baseclient._ClientInfo.ListCache;
+			this._Builder.ListCache = baseclient._Builder.ListCache;
 
 		}
 
@@ -533,7 +533,7 @@ namespace MELVALOR.Net {
 		/// ディレクトリリストキャッシュを削除する
 		/// </summary>
 		public void ListCacheRefresh() {
-			this._ClientInfo.ListCache.Clear();
+			this._Builder.ListCache.Clear();
 		}
 
 		/// <summary>
@@ -541,10 +541,10 @@ namespace MELVALOR.Net {
 		/// </summary>
 		/// <param name="path">無効化するパス</param>
 		internal void InvalidateListCache(IPath path) {
-			this._ClientInfo.ListCache.Remove(path);
+			this._Builder.ListCache.Remove(path);
 			//ディレクトリの場合は上位ディレクトリのキャッシュも無効化する
 			if(path is DirectoryPath && !((DirectoryPath)path).IsRoot) {
-				this._ClientInfo.ListCache.Remove(path.Parent);
+				this._Builder.ListCache.Remove(path.Parent);
 			}
 
 		}
@@ -557,7 +557,7 @@ namespace MELVALOR.Net {
 		/// <returns>存在する場合はtrue</returns>
 		internal bool FileExists(DirectoryPath path) {
 			//リストキャッシュに存在すれば確認済み
-			if(this._ClientInfo.ListCache.GetContent(path) != null) {
+			if(this._Builder.ListCache.GetContent(path) != null) {
 				return true;
 			}
 			ChangeDirectory  command = new ChangeDirectory(path);
