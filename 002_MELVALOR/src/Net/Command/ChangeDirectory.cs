@@ -45,7 +45,7 @@ namespace MELVALOR.Net.Command
                     if (ChangeTo(t) == false)
                     {
                         // フォルダ階層が見つからないことが原因の失敗の場合
-                        if (response.Code == (ReplyCode)550 && try_recommand != false)
+                        if (response.Code == ReplyCode.FileUnavailable && try_recommand != false)
                         {
                             // recommand禁止
                             try_recommand = false;
@@ -129,19 +129,19 @@ namespace MELVALOR.Net.Command
             // レスポンスの値
             switch (response.Code)
             {
-                case (ReplyCode)250:
+                case ReplyCode.RequestedActionOkay:
                     // Successに成功した場合
                     return true;
 
-                case (ReplyCode)501:
+                case ReplyCode.SyntaxErrorInArguments:
                 // 失敗した時
-                case (ReplyCode)550:
+                case ReplyCode.FileUnavailable:
                     // 失敗した時
                     result = new FtpErrorException(response, t, "存在しないディレクトリを参照しようとしました。\r\n"
                                                     + target.Path);
                     return false;
 
-                case (ReplyCode)10001:
+                case ReplyCode.ResponseTimeout:
                     // サーバーからのレスポンスがなかった時
                     result = new FtpErrorException(response, t, "サーバーからのレスポンスがありませんでした。\r\n通信はタイムアウトしました。");
                     return false;

@@ -41,12 +41,12 @@ namespace MELVALOR.Net.Command
             // レスポンスの値
             switch (response.Code)
             {
-                case (ReplyCode)226:
-                case (ReplyCode)250:
+                case ReplyCode.ClosingDataConnection:
+                case ReplyCode.RequestedActionOkay:
                     // 削除に成功した場合
                     return true;
 
-                case (ReplyCode)550:
+                case ReplyCode.FileUnavailable:
                     // 削除に失敗した時
                     {
                         string msg = "ファイル又は、フォルダの削除に失敗しました。\r\n"
@@ -55,7 +55,7 @@ namespace MELVALOR.Net.Command
                         return false;
                     }
 
-                case (ReplyCode)10001:
+                case ReplyCode.ResponseTimeout:
                     // サーバーからのレスポンスがなかった時
                     result = new FtpErrorException(response, t, "サーバーからのレスポンスがありませんでした。\r\n通信はタイムアウトしました。");
                     return false;

@@ -200,7 +200,7 @@ namespace MELVALOR.Net.Command
             catch
             {
                 hasFailed = true;
-                result = new FtpErrorException((ReplyCode)10004, "コマンド処理が失敗しました。");
+                result = new FtpErrorException(ReplyCode.UnknownReply, "コマンド処理が失敗しました。");
             }
 
             isComplete = true;
@@ -248,7 +248,7 @@ namespace MELVALOR.Net.Command
             }
 
             // レスポンスの受信に失敗した場合、タイムアウトを設定する
-            response = new FtpResponse(response, (ReplyCode)10001); //Timeoutレスポンス情報を値として格納する
+            response = new FtpResponse(response, ReplyCode.ResponseTimeout); //Timeoutレスポンス情報を値として格納する
 
             // コマンド処理が失敗したことを示す値を返す
             return false;

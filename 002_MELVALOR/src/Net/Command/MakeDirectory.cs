@@ -41,24 +41,24 @@ namespace MELVALOR.Net.Command
             // レスポンスの値
             switch (response.Code)
             {
-                case (ReplyCode)250:
-                case (ReplyCode)257:
+                case ReplyCode.RequestedActionOkay:
+                case ReplyCode.PathCreated:
                     // 作成に成功した場合
                     return true;
 
-                case (ReplyCode)550:
+                case ReplyCode.FileUnavailable:
                     // 作成に失敗した時（存在しないディレクトリを参照しようとした時）
                     result = new FtpErrorException(response, t, "存在しないディレクトリを参照しようとしました。\r\n"
                                                     + directory.Path);
                     return false;
 
-                case (ReplyCode)521:
+                case ReplyCode.ServiceUnavailable:
                     // 作成に失敗した時（ファイル/フォルダがすでに存在する場合）
                     result = new FtpErrorException(response, t, "ディレクトリを作成できません。ディレクトリはすでに存在します。\r\n"
                                                     + directory.Path);
                     return false;
 
-                case (ReplyCode)10001:
+                case ReplyCode.ResponseTimeout:
                     // サーバーからのレスポンスがなかった時
                     result = new FtpErrorException(response, t, "サーバーからのレスポンスがありませんでした。\r\n通信はタイムアウトしました。");
                     return false;

@@ -39,7 +39,7 @@ namespace MELVALOR.Net.Command
             // レスポンスの値
             switch (response.Code)
             {
-                case (ReplyCode)227:
+                case ReplyCode.EnteringPassiveMode:
                     {
                         // 新規データ通信用のアドレスとポート番号を表す文字を取得します
                         string enter_response = response.Text; //227 Entering passive mode (h1,h2,h3,h4,p1,p2)
@@ -67,7 +67,7 @@ namespace MELVALOR.Net.Command
                         // 接続に失敗したらエラーを返す
                         if (dataConnection.Connect() == false)
                         {
-                            result = new FtpErrorException((ReplyCode)10003, "データコネクションの接続に失敗しました");
+                            result = new FtpErrorException(ReplyCode.LocalFailure, "データコネクションの接続に失敗しました");
                             return false;
                         }
 
@@ -76,7 +76,7 @@ namespace MELVALOR.Net.Command
                         return true;
                     }
 
-                case (ReplyCode)10001:
+                case ReplyCode.ResponseTimeout:
                     // サーバーからのレスポンスがなかった時
                     result = new FtpErrorException(response, t, "サーバーからのレスポンスがありませんでした。\r\n通信はタイムアウトしました。");
                     return false;

@@ -19,7 +19,7 @@ namespace MELVALOR.Net.Command
             // レスポンスの値
             switch (response.Code)
             {
-                case (ReplyCode)257:
+                case ReplyCode.PathCreated:
                     {
                         // カレントディレクトリを表すフォルダパスを、"で囲まれた部分から作成します
                         string[] parts = response.Text.Split('"');
@@ -44,7 +44,7 @@ namespace MELVALOR.Net.Command
                     }
                     return true;
 
-                case (ReplyCode)10001:
+                case ReplyCode.ResponseTimeout:
                     // サーバーからのレスポンスがなかった時
                     result = new FtpErrorException(response, t, "サーバーからのレスポンスがありませんでした。\r\n通信はタイムアウトしました。");
                     return false;

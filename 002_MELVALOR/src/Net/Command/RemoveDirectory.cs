@@ -40,12 +40,12 @@ namespace MELVALOR.Net.Command
             // 受信したレスポンス
             switch (response.Code)
             {
-                case (ReplyCode)250:
-                case (ReplyCode)257:
+                case ReplyCode.RequestedActionOkay:
+                case ReplyCode.PathCreated:
                     // 削除に成功した場合
                     return true;
 
-                case (ReplyCode)550:
+                case ReplyCode.FileUnavailable:
                     // 削除に失敗した時
                     {
                         string msg = "ファイル又は、フォルダの削除に失敗しました。\r\n"
@@ -54,7 +54,7 @@ namespace MELVALOR.Net.Command
                         return false;
                     }
 
-                case (ReplyCode)10001:
+                case ReplyCode.ResponseTimeout:
                     // サーバーからのレスポンスがなかった時
                     result = new FtpErrorException(response, t, "サーバーからのレスポンスがありませんでした。\r\n通信はタイムアウトしました。");
                     return false;

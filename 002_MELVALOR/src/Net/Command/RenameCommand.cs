@@ -54,11 +54,11 @@ namespace MELVALOR.Net.Command
             SendCommand(t);
             switch(response.Code)
             {
-                case (ReplyCode)350:
+                case ReplyCode.RequestFilePending:
                     // サーバーにRnFrコマンドの送信に成功した時
                     break;
 
-                case (ReplyCode)10001:
+                case ReplyCode.ResponseTimeout:
                     // サーバーからのレスポンスがなかった時
                     result = new FtpErrorException(response, t, "サーバーからのレスポンスがありませんでした。\r\n通信はタイムアウトしました。");
                     return false;
@@ -77,11 +77,11 @@ namespace MELVALOR.Net.Command
             SendCommand(t);
             switch( response.Code )
             {
-                case (ReplyCode)250:
+                case ReplyCode.RequestedActionOkay:
                     // 成功した場合
                     return true;
 
-                case (ReplyCode)10001:
+                case ReplyCode.ResponseTimeout:
                     // サーバーからのレスポンスがなかった時
                     result = new FtpErrorException(response, t, "サーバーからのレスポンスがありませんでした。\r\n通信はタイムアウトしました。");
                     return false;

@@ -29,11 +29,11 @@ namespace MELVALOR.Net.Command
             // レスポンスの値
             switch (response.Code)
             {
-                case (ReplyCode)200:
-                case (ReplyCode)250:
+                case ReplyCode.CommandOkay:
+                case ReplyCode.RequestedActionOkay:
                     return true;
 
-                case (ReplyCode)10001:
+                case ReplyCode.ResponseTimeout:
                     result = new FtpErrorException(response, t, "サーバーからのレスポンスがありませんでした。\r\n通信はタイムアウトしました。");
                     return false;
 

@@ -19,7 +19,7 @@ namespace MELVALOR.Net.Command
 			SendCommand(sendCommand);
 			switch (response.Code) {
 				case ReplyCode.SystemTypeReply:
-					m_systemType = response.GetLine(215).Trim();
+					m_systemType = response.GetLine((int)ReplyCode.SystemTypeReply).Trim();
 					return true;
 				case ReplyCode.ResponseTimeout:
 					result = new FtpErrorException(response, sendCommand, "サーバーからのレスポンスがありませんでした。\r\n通信はタイムアウトしました。");

@@ -41,11 +41,11 @@ namespace MELVALOR.Net.Command
             SendCommand(t);
             switch (response.Code)
             {
-                case (ReplyCode)200:
+                case ReplyCode.CommandOkay:
                     // 成功した場合
                     return true;
 
-                case (ReplyCode)10001:
+                case ReplyCode.ResponseTimeout:
                     // サーバーからのレスポンスがなかった時
                     result = new FtpErrorException(response, t, "サーバーからのレスポンスがありませんでした。\r\n通信はタイムアウトしました。");
                     return false;
