@@ -321,8 +321,8 @@ namespace MELVALOR.IO
 		/// <param name="path">ディレクトリ名</param>
 		/// <returns>生成された <see cref="DirectoryInfo"/> </returns>
 		public DirectoryInfo CreateSubdirectory( string path ) {
-			string FilePath = Path.Combine( this.directoryPath.Path, path );
-			DirectoryInfo Info = new DirectoryInfo( FtpClient, FilePath );
+			string subdirectoryPath = Path.Combine( this.directoryPath.Path, path );
+			DirectoryInfo Info = new DirectoryInfo( FtpClient, subdirectoryPath );
 			if (Info.Exists)
 				throw new IOException("ディレクトリはすでに存在します。");
 			Info.Make();

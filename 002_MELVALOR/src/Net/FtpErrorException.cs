@@ -10,7 +10,7 @@ namespace MELVALOR.Net {
 		internal readonly ReplyCode		 ErrorCode;
 		/// <summary>応答コードの数値</summary>
 		public readonly int				 ErrorNumber;
-		/// <summary>サーバーからの応答</summary>
+		/// <summary>送信したコマンド</summary>
 		public readonly string			 Detail;
 		/// <summary>ユーザー向けエラー文</summary>
 		public readonly string			 Description;
@@ -19,25 +19,25 @@ namespace MELVALOR.Net {
 		/// <summary>
 		/// 例外を初期化するコンストラクタ
 		/// </summary>
-		/// <param name="Sender">サーバーの応答</param>
-		/// <param name="Reponse">サーバーからの応答</param>
-		internal FtpErrorException(FtpResponse Sender , string Reponse) : base("予期せぬエラーが発生しました(code = " + Sender.Code + ")\r\n" + Reponse + "\r\n" + Sender.GetLine((int)Sender.Code)) {
-			ErrorCode		= Sender.Code;
-			Detail			= Reponse;
-			Description		= Sender.GetLine((int)ErrorCode);
+		/// <param name="Response">サーバーの応答</param>
+		/// <param name="Command">送信したコマンド</param>
+		internal FtpErrorException(FtpResponse Response , string Command) : base("予期せぬエラーが発生しました(code = " + Response.Code + ")\r\n" + Command + "\r\n" + Response.GetLine((int)Response.Code)) {
+			ErrorCode		= Response.Code;
+			Detail			= Command;
+			Description		= Response.GetLine((int)ErrorCode);
 			ErrorNumber		= (int)ErrorCode;
 		}
 
 		/// <summary>
 		/// 例外を初期化するコンストラクタ
 		/// </summary>
-		/// <param name="Sender">サーバーの応答</param>
-		/// <param name="Reponse">サーバーからの応答</param>
+		/// <param name="Response">サーバーの応答</param>
+		/// <param name="Command">送信したコマンド</param>
 		/// <param name="Message">開発者向けエラー文</param>
-		internal FtpErrorException(FtpResponse Sender , string Reponse , string Message) : base(Message) {
-			ErrorCode		= Sender.Code;
-			Detail			= Reponse;
-			Description		= Sender.GetLine((int)ErrorCode);
+		internal FtpErrorException(FtpResponse Response , string Command , string Message) : base(Message) {
+			ErrorCode		= Response.Code;
+			Detail			= Command;
+			Description		= Response.GetLine((int)ErrorCode);
 			ErrorNumber		= (int)ErrorCode;
 		}
 

@@ -80,11 +80,11 @@ namespace MELVALOR.Net {
 				if(_MessageList.Count <= this._CurrentIndex)
 					return null;
 
-				MessageArgs tmpLog = (MessageArgs)_MessageList[this._CurrentIndex];
+				MessageArgs message = (MessageArgs)_MessageList[this._CurrentIndex];
 
 				this._CurrentIndex++;
 
-				return tmpLog;
+				return message;
 			}
 		}
 

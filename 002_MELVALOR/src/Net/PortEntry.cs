@@ -14,17 +14,17 @@ namespace MELVALOR.Net
         /// </summary>
         internal int NextPort()
         {
-            int tmp;
+            int port;
             lock (m_lock)
             {
-                tmp = m_curPort;
+                port = m_curPort;
                 m_curPort++;
                 if (EndPort < m_curPort)
                 {
                     m_curPort = StartPort;
                 }
             }
-            return tmp;
+            return port;
         }
         private int m_curPort;
         private object m_lock;

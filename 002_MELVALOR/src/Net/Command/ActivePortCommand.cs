@@ -52,8 +52,8 @@ namespace MELVALOR.Net.Command
             connection.ReceiveBufferSize = bufferSize;
             dataConnection = connection;
 
-            string t = "PORT " + connection.GetPortArgument();
-            SendCommand(t);
+            string command = "PORT " + connection.GetPortArgument();
+            SendCommand(command);
             switch (response.Code)
             {
                 case ReplyCode.CommandOkay:
@@ -63,11 +63,11 @@ namespace MELVALOR.Net.Command
 
                 case ReplyCode.ResponseTimeout:
                     // サーバーからのレスポンスがなかった時
-                    result = new FtpErrorException(response, t, "サーバーからのレスポンスがありませんでした。\r\n通信はタイムアウトしました。");
+                    result = new FtpErrorException(response, command, "サーバーからのレスポンスがありませんでした。\r\n通信はタイムアウトしました。");
                     return false;
 
                 default:
-                    result = new FtpErrorException(response, t);
+                    result = new FtpErrorException(response, command);
                     return false;
             }
         }

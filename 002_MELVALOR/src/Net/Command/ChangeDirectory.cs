@@ -30,19 +30,19 @@ namespace MELVALOR.Net.Command
             if (session.NoFullPathAccess)
             {
                 // 目的のディレクトリまでの移動経路をキューに格納します
-                Queue qu = new Queue(session.CurrentPath.GetRelativePath(target));
+                Queue steps = new Queue(session.CurrentPath.GetRelativePath(target));
 
                 // ルートからの再実行は1回だけ行う
                 bool try_recommand = true;
 
-                while (0 < qu.Count)
+                while (0 < steps.Count)
                 {
                     // 次の移動先を取り出す
-                    string t = (string)qu.Dequeue();
+                    string step = (string)steps.Dequeue();
 
                     // カレントディレクトリを変更する
                     // 変更できなかった場合
-                    if (ChangeTo(t) == false)
+                    if (ChangeTo(step) == false)
                     {
                         // フォルダ階層が見つからないことが原因の失敗の場合
                         if (response.Code == ReplyCode.FileUnavailable && try_recommand != false)
@@ -51,14 +51,14 @@ namespace MELVALOR.Net.Command
                             try_recommand = false;
 
                             // カレントフォルダの再設定
-                            qu = new Queue();
-                            qu.Enqueue(Path.DirectorySeparatorChar.ToString());
+                            steps = new Queue();
+                            steps.Enqueue(Path.DirectorySeparatorChar.ToString());
 
                             // 再度目的のディレクトリを探す
                             //（トップディレクトリに戻って移動し直す）
                             foreach (string s in new DirectoryPath().GetRelativePath(target))
                             {
-                                qu.Enqueue(s);
+                                steps.Enqueue(s);
                             }
                         }
                         else
@@ -68,7 +68,7 @@ namespace MELVALOR.Net.Command
                     }
                     else
                     {
-                        if (t.Equals(".."))
+                        if (step.Equals(".."))
                         {
                             // カレントディレクトリを変更する
                             session.CurrentPath = session.CurrentPath.Parent;
@@ -76,7 +76,7 @@ namespace MELVALOR.Net.Command
                         else
                         {
                             // カレントディレクトリを変更する
-                            session.CurrentPath = new DirectoryPath(session.CurrentPath,t);
+                            session.CurrentPath = new DirectoryPath(session.CurrentPath,step);
                         }
                     }
 
@@ -113,18 +113,18 @@ namespace MELVALOR.Net.Command
         private bool ChangeTo(string directory)
         {
             // コマンド処理を決める
-            string t;
+            string command;
             if (directory.Equals(".."))
             {
-                t = "CDUP";
+                command = "CDUP";
             }
             else
             {
-                t = "CWD " + directory;
+                command = "CWD " + directory;
             }
 
             //　コマンドを送信
-            SendCommand(t);
+            SendCommand(command);
 
             // レスポンスの値
             switch (response.Code)
@@ -137,18 +137,18 @@ namespace MELVALOR.Net.Command
                 // 失敗した時
                 case ReplyCode.FileUnavailable:
                     // 失敗した時
-                    result = new FtpErrorException(response, t, "存在しないディレクトリを参照しようとしました。\r\n"
+                    result = new FtpErrorException(response, command, "存在しないディレクトリを参照しようとしました。\r\n"
                                                     + target.Path);
                     return false;
 
                 case ReplyCode.ResponseTimeout:
                     // サーバーからのレスポンスがなかった時
-                    result = new FtpErrorException(response, t, "サーバーからのレスポンスがありませんでした。\r\n通信はタイムアウトしました。");
+                    result = new FtpErrorException(response, command, "サーバーからのレスポンスがありませんでした。\r\n通信はタイムアウトしました。");
                     return false;
 
                 default:
                     // それ以外の状態
-                    result = new FtpErrorException(response, t);
+                    result = new FtpErrorException(response, command);
                     return false;
             }
         }

@@ -15,9 +15,7 @@ namespace MELVALOR.Net.Command
 
         public int Count {
             get {
-                int count;
-                lock ((commands)) { count = commands.Count; }
-                return count;
+                lock (commands) { return commands.Count; }
             }
         }
 
@@ -42,7 +40,7 @@ namespace MELVALOR.Net.Command
         /// <exception cref="InvalidOperationException">キューが空の時</exception>
         public FtpCommand Dequeue()
         {
-            FtpCommand command, dequeued;
+            FtpCommand command;
 
             lock (commands)
             {
@@ -50,10 +48,9 @@ namespace MELVALOR.Net.Command
 
                 command = (FtpCommand)commands[0];
                 commands.RemoveAt(0);
-                dequeued = command;
             }
 
-            return dequeued;
+            return command;
         }
     }
 }

@@ -21,22 +21,22 @@ namespace MELVALOR.Net.Command
 
         protected override bool ExecuteCore()
         {
-            string t;
+            string command;
 
             // コマンドを作成する
             if (file.Parent.Equals(session.CurrentPath))
             {
                 // 目的のパスが現在のカレントディレクトリの下の場合は相対パスで削除する
-                t = "DELE " + file.Name;
+                command = "DELE " + file.Name;
             }
             else
             {
                 // 目的のパスが現在のカレントディレクトリの下にない場合は絶対パスで削除する
-                t = "DELE " + file.Path;
+                command = "DELE " + file.Path;
             }
 
             // コマンドを送信してファイルを削除する
-            SendCommand(t);
+            SendCommand(command);
 
             // レスポンスの値
             switch (response.Code)
@@ -51,18 +51,18 @@ namespace MELVALOR.Net.Command
                     {
                         string msg = "ファイル又は、フォルダの削除に失敗しました。\r\n"
                                      + "ファイル又は、フォルダ " + file.Path + " は存在しないか、アクセスできない状態です。";
-                        result = new FtpErrorException(response, t, msg);
+                        result = new FtpErrorException(response, command, msg);
                         return false;
                     }
 
                 case ReplyCode.ResponseTimeout:
                     // サーバーからのレスポンスがなかった時
-                    result = new FtpErrorException(response, t, "サーバーからのレスポンスがありませんでした。\r\n通信はタイムアウトしました。");
+                    result = new FtpErrorException(response, command, "サーバーからのレスポンスがありませんでした。\r\n通信はタイムアウトしました。");
                     return false;
 
                 default:
                     // それ以外の状態
-                    result = new FtpErrorException(response, t);
+                    result = new FtpErrorException(response, command);
                     return false;
             }
         }

@@ -132,49 +132,49 @@ namespace MELVALOR.Net.Command
         /// <param name="path">フォルダパスを指定します。</param>
         public void Load(string data, IPath path)
         {
-            string dat = path.Path + "\r\n" + data + "\r\n";
-            StringReader sr = new StringReader(dat);
+            string text = path.Path + "\r\n" + data + "\r\n";
+            StringReader sr = new StringReader(text);
 
-            string dt = string.Empty;
+            string block = string.Empty;
             while (sr.Peek() != -1)
             {
                 string s = sr.ReadLine();
 
                 // 空行が続いた場合は、格納するデータがないので読み飛ばす
-                if (s.Length == 0 && dt.Length == 0) { continue; }
+                if (s.Length == 0 && block.Length == 0) { continue; }
 
                 if (s.Length == 0)
                 {
                     // バッファに格納する値を作成する
-                    CacheEntry u = new CacheEntry(dt, (path is DirectoryPath)?(DirectoryPath)path:path.Parent);
+                    CacheEntry entry = new CacheEntry(block, (path is DirectoryPath)?(DirectoryPath)path:path.Parent);
                     try
                     {
                         cacheLock.AcquireWriterLock(-1);
 
                         // 古いバッファが存在するかを探し
-                        foreach (CacheEntry t in entries)
+                        foreach (CacheEntry old in entries)
                         {
                             // 古いバッファが存在したらその値を削除する
-                            if (t.Key.Equals(u.Key))
+                            if (old.Key.Equals(entry.Key))
                             {
-                                entries.Remove(t);
+                                entries.Remove(old);
                                 break;
                             }
                         }
 
                         // バッファに値を追加する
-                        entries.Add(u);
+                        entries.Add(entry);
                     }
                     finally
                     {
                         cacheLock.ReleaseWriterLock();
                     }
 
-                    dt = string.Empty;
+                    block = string.Empty;
                 }
                 else
                 {
-                    dt += s + "\r\n";
+                    block += s + "\r\n";
                 }
 
             }
@@ -225,12 +225,12 @@ namespace MELVALOR.Net.Command
                 // 重複している区切り記号を削除
                 {
                     int length = -1;
-                    string str1 = new string(Path.DirectorySeparatorChar, 1);
-                    string str2 = new string(Path.DirectorySeparatorChar, 2);
+                    string separator = new string(Path.DirectorySeparatorChar, 1);
+                    string doubleSeparator = new string(Path.DirectorySeparatorChar, 2);
                     while (length != Key.Length)
                     {
                         length = Key.Length;
-                        Key = Key.Replace(str2, str1);
+                        Key = Key.Replace(doubleSeparator, separator);
                     }
                 }
 

@@ -127,24 +127,24 @@ namespace MELVALOR.Net.Command
                 string body = IsNumeric(line, 0, 3) ? line.Substring(4) : line;
 
                 // 同じコードの行がなければ新しく格納する
-                ResponseLine on = new ResponseLine(lineCode);
+                ResponseLine entry = new ResponseLine(lineCode);
                 foreach (ResponseLine r in lines)
                 {
                     if (r.Code == lineCode)
                     {
                         r.Append(body);
                         r.Continues = continues;
-                        on = null;
+                        entry = null;
                         break;
                     }
                 }
 
                 // 新しく格納する際
-                if (on != null)
+                if (entry != null)
                 {
-                    on.Append(body);
-                    on.Continues = continues;
-                    lines.Add(on);
+                    entry.Append(body);
+                    entry.Continues = continues;
+                    lines.Add(entry);
                 }
 
                 text += line;

@@ -29,12 +29,12 @@ namespace MELVALOR.Net.Command
         protected override bool ExecuteCore()
         {
             //サイト情報文字列
-            string s = siteString;
+            string reply = siteString;
 
-            while (s != null)
+            while (reply != null)
             {
                 string command, displayText;
-                if (logon.Connection(s, out command, out displayText))
+                if (logon.Connection(reply, out command, out displayText))
                 {
                     // 接続コマンドの時、格納できるメッセージは1つの為、同じものが残らないように空にする
                     response.Reset();
@@ -43,7 +43,7 @@ namespace MELVALOR.Net.Command
                     if (SendCommand(command, displayText))
                     {
                         // 受信したレスポンスを次の接続処理に渡す
-                        s = response.Text;
+                        reply = response.Text;
                     }
                     else
                     {

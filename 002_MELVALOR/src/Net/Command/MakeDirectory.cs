@@ -21,22 +21,22 @@ namespace MELVALOR.Net.Command
 
         protected override bool ExecuteCore()
         {
-            string t;
+            string command;
 
             // コマンドを作成する
             if (directory.Parent.Equals(session.CurrentPath))
             {
                 // カレントディレクトリにディレクトリを作成する場合
-                t = "MKD " + directory.Name;
+                command = "MKD " + directory.Name;
             }
             else
             {
                 // カレントディレクトリ以外にディレクトリを作成する場合
-                t = "MKD " + directory.Path;
+                command = "MKD " + directory.Path;
             }
 
             //　作成コマンドを送信
-            SendCommand(t);
+            SendCommand(command);
 
             // レスポンスの値
             switch (response.Code)
@@ -48,24 +48,24 @@ namespace MELVALOR.Net.Command
 
                 case ReplyCode.FileUnavailable:
                     // 作成に失敗した時（存在しないディレクトリを参照しようとした時）
-                    result = new FtpErrorException(response, t, "存在しないディレクトリを参照しようとしました。\r\n"
+                    result = new FtpErrorException(response, command, "存在しないディレクトリを参照しようとしました。\r\n"
                                                     + directory.Path);
                     return false;
 
                 case ReplyCode.ServiceUnavailable:
                     // 作成に失敗した時（ファイル/フォルダがすでに存在する場合）
-                    result = new FtpErrorException(response, t, "ディレクトリを作成できません。ディレクトリはすでに存在します。\r\n"
+                    result = new FtpErrorException(response, command, "ディレクトリを作成できません。ディレクトリはすでに存在します。\r\n"
                                                     + directory.Path);
                     return false;
 
                 case ReplyCode.ResponseTimeout:
                     // サーバーからのレスポンスがなかった時
-                    result = new FtpErrorException(response, t, "サーバーからのレスポンスがありませんでした。\r\n通信はタイムアウトしました。");
+                    result = new FtpErrorException(response, command, "サーバーからのレスポンスがありませんでした。\r\n通信はタイムアウトしました。");
                     return false;
 
                 default:
                     // それ以外の状態
-                    result = new FtpErrorException(response, t);
+                    result = new FtpErrorException(response, command);
                     return false;
             }
         }

@@ -16,9 +16,7 @@ namespace MELVALOR.Net.Command
         /// </summary>
         public int Count {
             get {
-                int count;
-                lock ((queue)) { count = queue.Count; }
-                return count;
+                lock (queue) { return queue.Count; }
             }
         }
 

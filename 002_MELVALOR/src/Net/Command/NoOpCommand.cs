@@ -9,10 +9,10 @@ namespace MELVALOR.Net.Command
 
         protected override bool ExecuteCore()
         {
-            string t = "NOOP";
+            string command = "NOOP";
 
             //　コマンドを送信
-            SendCommand(t);
+            SendCommand(command);
             switch (response.Code)
             {
                 case ReplyCode.CommandOkay:
@@ -21,12 +21,12 @@ namespace MELVALOR.Net.Command
 
                 case ReplyCode.ResponseTimeout:
                     // サーバーからのレスポンスがなかった時
-                    result = new FtpErrorException(response, t, "サーバーからのレスポンスがありませんでした。\r\n通信はタイムアウトしました。");
+                    result = new FtpErrorException(response, command, "サーバーからのレスポンスがありませんでした。\r\n通信はタイムアウトしました。");
                     return false;
 
                 default:
                     // それ以外の状態
-                    result = new FtpErrorException(response, t);
+                    result = new FtpErrorException(response, command);
                     return false;
             }
         }

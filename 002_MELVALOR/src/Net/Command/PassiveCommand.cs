@@ -31,10 +31,10 @@ namespace MELVALOR.Net.Command
 
         protected override bool ExecuteCore()
         {
-            string t = "PASV";
+            string command = "PASV";
 
             //　コマンドを送信
-            SendCommand("PASV");
+            SendCommand(command);
 
             // レスポンスの値
             switch (response.Code)
@@ -78,12 +78,12 @@ namespace MELVALOR.Net.Command
 
                 case ReplyCode.ResponseTimeout:
                     // サーバーからのレスポンスがなかった時
-                    result = new FtpErrorException(response, t, "サーバーからのレスポンスがありませんでした。\r\n通信はタイムアウトしました。");
+                    result = new FtpErrorException(response, command, "サーバーからのレスポンスがありませんでした。\r\n通信はタイムアウトしました。");
                     return false;
 
                 default:
                     // それ以外の状態
-                    result = new FtpErrorException(response, t);
+                    result = new FtpErrorException(response, command);
                     return false;
             }
         }

@@ -20,22 +20,22 @@ namespace MELVALOR.Net.Command
 
         protected override bool ExecuteCore()
         {
-            string t;
+            string command;
 
             // コマンドを作成する
             if (directory.Parent.Equals(session.CurrentPath))
             {
                 // 目的のフォルダがカレントディレクトリに存在する場合
-                t = "RMD " + directory.Name;
+                command = "RMD " + directory.Name;
             }
             else
             {
                 // カレントディレクトリに目的のフォルダが存在しない場合
-                t = "RMD " + directory.Path;
+                command = "RMD " + directory.Path;
             }
 
             // コマンドを送信してディレクトリを削除する
-            SendCommand(t);
+            SendCommand(command);
 
             // 受信したレスポンス
             switch (response.Code)
@@ -50,18 +50,18 @@ namespace MELVALOR.Net.Command
                     {
                         string msg = "ファイル又は、フォルダの削除に失敗しました。\r\n"
                                      + "ファイル又は、フォルダ " + directory.Path + " は存在しないか、アクセスできない状態です。";
-                        result = new FtpErrorException(response, t, msg);
+                        result = new FtpErrorException(response, command, msg);
                         return false;
                     }
 
                 case ReplyCode.ResponseTimeout:
                     // サーバーからのレスポンスがなかった時
-                    result = new FtpErrorException(response, t, "サーバーからのレスポンスがありませんでした。\r\n通信はタイムアウトしました。");
+                    result = new FtpErrorException(response, command, "サーバーからのレスポンスがありませんでした。\r\n通信はタイムアウトしました。");
                     return false;
 
                 default:
                     // それ以外の状態
-                    result = new FtpErrorException(response, t);
+                    result = new FtpErrorException(response, command);
                     return false;
             }
         }

@@ -50,8 +50,8 @@ namespace MELVALOR.Net.Command
             }
 
             //　名前変更前のファイル・フォルダの名前を送信
-            string t = "RNFR " + from_path;
-            SendCommand(t);
+            string command = "RNFR " + from_path;
+            SendCommand(command);
             switch(response.Code)
             {
                 case ReplyCode.RequestFilePending:
@@ -60,12 +60,12 @@ namespace MELVALOR.Net.Command
 
                 case ReplyCode.ResponseTimeout:
                     // サーバーからのレスポンスがなかった時
-                    result = new FtpErrorException(response, t, "サーバーからのレスポンスがありませんでした。\r\n通信はタイムアウトしました。");
+                    result = new FtpErrorException(response, command, "サーバーからのレスポンスがありませんでした。\r\n通信はタイムアウトしました。");
                     return false;
 
                 default:
                     // それ以外の状態
-                    result = new FtpErrorException(response, t);
+                    result = new FtpErrorException(response, command);
                     return false;
             }
 
@@ -73,8 +73,8 @@ namespace MELVALOR.Net.Command
             response.Reset();
 
             // 名前変更後のファイル・フォルダの名前を送信
-            t = "RNTO " + to_path;
-            SendCommand(t);
+            command = "RNTO " + to_path;
+            SendCommand(command);
             switch( response.Code )
             {
                 case ReplyCode.RequestedActionOkay:
@@ -83,12 +83,12 @@ namespace MELVALOR.Net.Command
 
                 case ReplyCode.ResponseTimeout:
                     // サーバーからのレスポンスがなかった時
-                    result = new FtpErrorException(response, t, "サーバーからのレスポンスがありませんでした。\r\n通信はタイムアウトしました。");
+                    result = new FtpErrorException(response, command, "サーバーからのレスポンスがありませんでした。\r\n通信はタイムアウトしました。");
                     return false;
 
                 default:
                     // それ以外の状態
-                    result = new FtpErrorException(response, t);
+                    result = new FtpErrorException(response, command);
                     return false;
             }
         }

@@ -21,10 +21,10 @@ namespace MELVALOR.Net.Command
 
         protected override bool ExecuteCore()
         {
-            string t = "SITE " + order;
+            string command = "SITE " + order;
 
             // コマンドの送信
-            SendCommand(t);
+            SendCommand(command);
 
             // レスポンスの値
             switch (response.Code)
@@ -34,11 +34,11 @@ namespace MELVALOR.Net.Command
                     return true;
 
                 case ReplyCode.ResponseTimeout:
-                    result = new FtpErrorException(response, t, "サーバーからのレスポンスがありませんでした。\r\n通信はタイムアウトしました。");
+                    result = new FtpErrorException(response, command, "サーバーからのレスポンスがありませんでした。\r\n通信はタイムアウトしました。");
                     return false;
 
                 default:
-                    result = new FtpErrorException(response, t);
+                    result = new FtpErrorException(response, command);
                     return false;
             }
         }

@@ -22,23 +22,23 @@ namespace MELVALOR.Net.Command
         protected override bool ExecuteCore()
         {
             // コマンドの文字列
-            string t = string.Empty;
+            string command = string.Empty;
 
             // コマンド処理を決める
             switch (transferType)
             {
                 case TransferTypes.ASCII:
                     // データタイプがASCIIの場合
-                    t = "TYPE A";
+                    command = "TYPE A";
                     break;
 
                 case TransferTypes.BINARY:
                     // データタイプがBINARYの場合
-                    t = "TYPE I";
+                    command = "TYPE I";
                     break;
             }
 
-            SendCommand(t);
+            SendCommand(command);
             switch (response.Code)
             {
                 case ReplyCode.CommandOkay:
@@ -47,12 +47,12 @@ namespace MELVALOR.Net.Command
 
                 case ReplyCode.ResponseTimeout:
                     // サーバーからのレスポンスがなかった時
-                    result = new FtpErrorException(response, t, "サーバーからのレスポンスがありませんでした。\r\n通信はタイムアウトしました。");
+                    result = new FtpErrorException(response, command, "サーバーからのレスポンスがありませんでした。\r\n通信はタイムアウトしました。");
                     return false;
 
                 default:
                     // それ以外の状態
-                    result = new FtpErrorException(response, t);
+                    result = new FtpErrorException(response, command);
                     return false;
             }
         }

@@ -60,13 +60,13 @@ namespace MELVALOR.Net.DataConnection
 		/// <returns>IPアドレスとポートを、RFC959で定められた文字列</returns>
 		public string GetPortArgument() {
 			byte[] ipByte = m_endPoint.Address.GetAddressBytes();
-			string tmp = ipByte[0].ToString() + ",";
-			tmp += ipByte[1].ToString() + ",";
-			tmp += ipByte[2].ToString() + ",";
-			tmp += ipByte[3].ToString() + ",";
-			tmp += (m_endPoint.Port / 256).ToString() + ",";
-			tmp += (m_endPoint.Port - ((m_endPoint.Port / 256) * 256)).ToString();
-			return tmp;
+			string argument = ipByte[0].ToString() + ",";
+			argument += ipByte[1].ToString() + ",";
+			argument += ipByte[2].ToString() + ",";
+			argument += ipByte[3].ToString() + ",";
+			argument += (m_endPoint.Port / 256).ToString() + ",";
+			argument += (m_endPoint.Port - ((m_endPoint.Port / 256) * 256)).ToString();
+			return argument;
 		}
 	}
 }
