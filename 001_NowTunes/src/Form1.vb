@@ -1212,7 +1212,7 @@ ClosErr:
     End Sub
 
     Public Sub SaveListHtml(ByVal HtmlName As String)
-        Dim Playcount As Object
+        Dim randsec As Object
         Dim oStreamWriter As IO.StreamWriter
         Dim tdint() As Long = {1, 1, 1, 1, 0, 1, 0}
         Dim tdstring As String
@@ -1276,8 +1276,8 @@ ClosErr:
             Else
                 oStreamWriter.WriteLine("<tr class=""nowtunes_tr1"">")
             End If
-            Playcount = New System.Random
-            randomno = Playcount.Next(1, 10)
+            randsec = New System.Random
+            randomno = randsec.Next(1, 10)
             For tdread = 0 To 6
                 tditem = GetINIValue("PlayList", "Disp" & Strings.Right("0" & tdread, 2), "", GetAppPath() & "NowTunes.ini")
                 If tditem = "1" Or (tditem = "" And tdint(tdread) = 1) Then
@@ -1634,11 +1634,11 @@ ClosErr:
         If iTunesApp Is Nothing Then
             iTunesApp = New iTunesLib.iTunesApp
         End If
-        Dim song0, song1 As Boolean
-        Dim song2 As Long
-        iTunesApp.GetPlayerButtonsState(song0, song2, song1)
+        Dim prevEnabled, nextEnabled As Boolean
+        Dim playState As Long
+        iTunesApp.GetPlayerButtonsState(prevEnabled, playState, nextEnabled)
         iTunesApp.PlayPause()
-        If song2 = ITPlayButtonState.ITPlayButtonStatePlayDisabled Or song2 = ITPlayButtonState.ITPlayButtonStatePlayEnabled Then
+        If playState = ITPlayButtonState.ITPlayButtonStatePlayDisabled Or playState = ITPlayButtonState.ITPlayButtonStatePlayEnabled Then
             Button3.ImageIndex = 1
             MenuItem5.Text = "停止"
         Else
@@ -1675,10 +1675,10 @@ PlayErr:
         If iTunesApp Is Nothing Then
             Exit Sub
         End If
-        Dim song0, song1 As Boolean
-        Dim song2 As Long
-        iTunesApp.GetPlayerButtonsState(song0, song2, song1)
-        If song2 = ITPlayButtonState.ITPlayButtonStatePlayDisabled Or song2 = ITPlayButtonState.ITPlayButtonStatePlayEnabled Then
+        Dim prevEnabled, nextEnabled As Boolean
+        Dim playState As Long
+        iTunesApp.GetPlayerButtonsState(prevEnabled, playState, nextEnabled)
+        If playState = ITPlayButtonState.ITPlayButtonStatePlayDisabled Or playState = ITPlayButtonState.ITPlayButtonStatePlayEnabled Then
             Button3.ImageIndex = 0
             MenuItem5.Text = "再生"
         Else
@@ -1778,11 +1778,11 @@ PlayErr:
         If iTunesApp Is Nothing Then
             iTunesApp = New iTunesLib.iTunesApp
         End If
-        Dim song0, song1 As Boolean
-        Dim song2 As Long
-        iTunesApp.GetPlayerButtonsState(song0, song2, song1)
+        Dim prevEnabled, nextEnabled As Boolean
+        Dim playState As Long
+        iTunesApp.GetPlayerButtonsState(prevEnabled, playState, nextEnabled)
         iTunesApp.PlayPause()
-        If song2 = ITPlayButtonState.ITPlayButtonStatePlayDisabled Or song2 = ITPlayButtonState.ITPlayButtonStatePlayEnabled Then
+        If playState = ITPlayButtonState.ITPlayButtonStatePlayDisabled Or playState = ITPlayButtonState.ITPlayButtonStatePlayEnabled Then
             Button3.ImageIndex = 1
             MenuItem5.Text = "停止"
         Else
@@ -1848,14 +1848,14 @@ ButtonErr:
 
     Private Sub Button6_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button6.Click
         Dim twituser As String
-        Dim twitpass0, twitpass As String
+        Dim twitstatus, twitpass As String
         twituser = GetINIValue("Twitter", "User", "", GetAppPath() & "NowTunes.ini")
         twitpass = GetINIValue("Twitter", "Password", "", GetAppPath() & "NowTunes.ini")
         twitpass = DecodePassword(twitpass, "__NowTunes")
         If nowalbum <> "" And twituser <> "" Then
-            twitpass0 = "NowTunes : " & nowalbum & " / " & nowsinger
+            twitstatus = "NowTunes : " & nowalbum & " / " & nowsinger
             If nowalbum <> twitalbum Or nowsinger <> twitsinger Then
-                If TwitPost(twitpass0, twituser, twitpass) <> 0 Then
+                If TwitPost(twitstatus, twituser, twitpass) <> 0 Then
                     MsgBox("Twitterへの送信に失敗しました。")
                 Else
                     MsgBox("Twitterへ投稿しました。")
@@ -1891,7 +1891,7 @@ ButtonErr:
         webReq.ServicePoint.Expect100Continue = False
 
         Dim st As System.IO.Stream = Nothing
-        Dim responce As System.Net.HttpWebResponse = Nothing
+        Dim response As System.Net.HttpWebResponse = Nothing
         Try
             'データをPOST送信するためのStreamを取得
             Dim newStream As System.IO.Stream = webReq.GetRequestStream()
@@ -1900,14 +1900,14 @@ ButtonErr:
             'Streamを閉じる
             newStream.Close()
 
-            responce = CType(webReq.GetResponse(), System.Net.HttpWebResponse)
-            st = responce.GetResponseStream()
+            response = CType(webReq.GetResponse(), System.Net.HttpWebResponse)
+            st = response.GetResponseStream()
         Catch ex As System.Exception
             Return (-1)
         End Try
         '閉じる
-        responce.Close()
-        responce = Nothing
+        response.Close()
+        response = Nothing
         Return (0)
     End Function
 

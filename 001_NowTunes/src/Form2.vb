@@ -107,12 +107,12 @@ Public Class Form2
 
     Private Sub Form2_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim ReadString As String
-        Dim ShowPlayListName As String
-        Dim ShowPlayListPass As String
-        Dim ShowPlayListUser As String
-        Dim ShowPlayListPath As String
-        Dim ShowPlayListHtml As String
-        Dim ShowPlayListPlaylist As String
+        Dim ShowServerName As String
+        Dim ShowTwitPassword As String
+        Dim ShowUserName As String
+        Dim ShowPath As String
+        Dim ShowHtmlName As String
+        Dim ShowPlaylistName As String
         Dim ShowPlayListMax As Long
         Dim ShowAmazonAssociateID As String
         Dim ShowEncodePassword As String
@@ -165,19 +165,19 @@ Public Class Form2
         End If
 
 
-        ShowPlayListName = GetINIValue("FTP", "Server", "", GetAppPath() & "NowTunes.ini")
-        ServerText.Text = ShowPlayListName
-        ShowPlayListUser = GetINIValue("FTP", "UserName", "", GetAppPath() & "NowTunes.ini")
-        UserText.Text = ShowPlayListUser
+        ShowServerName = GetINIValue("FTP", "Server", "", GetAppPath() & "NowTunes.ini")
+        ServerText.Text = ShowServerName
+        ShowUserName = GetINIValue("FTP", "UserName", "", GetAppPath() & "NowTunes.ini")
+        UserText.Text = ShowUserName
         ShowEncodePassword = GetINIValue("FTP", "Password", "", GetAppPath() & "NowTunes.ini")
         DecodeString = DecodePassword(ShowEncodePassword, "__NowTunes")
         PassText.Text = DecodeString
-        ShowPlayListPath = GetINIValue("FTP", "Path", "", GetAppPath() & "NowTunes.ini")
-        PathText.Text = ShowPlayListPath
-        ShowPlayListHtml = GetINIValue("FTP", "HtmlName", "", GetAppPath() & "NowTunes.ini")
-        HtmlText.Text = ShowPlayListHtml
-        ShowPlayListPlaylist = GetINIValue("FTP", "PlaylistName", "", GetAppPath() & "NowTunes.ini")
-        PlaylistText.Text = ShowPlayListPlaylist
+        ShowPath = GetINIValue("FTP", "Path", "", GetAppPath() & "NowTunes.ini")
+        PathText.Text = ShowPath
+        ShowHtmlName = GetINIValue("FTP", "HtmlName", "", GetAppPath() & "NowTunes.ini")
+        HtmlText.Text = ShowHtmlName
+        ShowPlaylistName = GetINIValue("FTP", "PlaylistName", "", GetAppPath() & "NowTunes.ini")
+        PlaylistText.Text = ShowPlaylistName
 
         ReadString = GetINIValue("FTP", "PlaylistMax", "100", GetAppPath() & "NowTunes.ini")
         ' The implicit String-to-Long conversion throws on non-numeric text, so a hand-edited INI
@@ -283,10 +283,10 @@ Public Class Form2
         ShowAmazonAssociateID = GetINIValue("Amazon", "AssociateID", "YOUR_ASSOCIATE_ID", GetAppPath() & "NowTunes.ini")
         AmazonText.Text = ShowAmazonAssociateID
 
-        ShowPlayListUser = GetINIValue("Twitter", "User", "", GetAppPath() & "NowTunes.ini")
-        TwitUser.Text = ShowPlayListUser
-        ShowPlayListPass = GetINIValue("Twitter", "Password", "", GetAppPath() & "NowTunes.ini")
-        TwitPass.Text = DecodePassword(ShowPlayListPass, "__NowTunes")
+        ShowUserName = GetINIValue("Twitter", "User", "", GetAppPath() & "NowTunes.ini")
+        TwitUser.Text = ShowUserName
+        ShowTwitPassword = GetINIValue("Twitter", "Password", "", GetAppPath() & "NowTunes.ini")
+        TwitPass.Text = DecodePassword(ShowTwitPassword, "__NowTunes")
 
     End Sub
 
