@@ -1,5 +1,4 @@
 using System;
-using MELVALOR.IO;
 
 namespace MELVALOR.PathString
 {
